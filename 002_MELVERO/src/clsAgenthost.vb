@@ -1,0 +1,472 @@
+Option Strict On
+Option Explicit On
+
+Imports System.Text.RegularExpressions
+
+Imports LabTech.Interfaces
+Imports MySql.Data
+Imports MySql.Data.MySqlClient
+
+Friend Class clsAgenthost
+    Implements LabTech.Interfaces.IControlCenter
+
+#Region "Declarations and things"
+    Private mIndicationUsed As Boolean
+    Private mIndicationFlagUsed As Boolean
+    Private mClientExternalIDUsed As Boolean
+    Private mContactExternalIDUsed As Boolean
+    Private mClientGUIDUsed As Boolean
+    Private mContactGUIDUsed As Boolean
+    Private mTicketSync As Boolean
+
+
+    Public Property ClientExternalIDUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.ClientExternalIDUsed
+        Get
+            Return mClientExternalIDUsed
+        End Get
+        Set(ByVal Value As Boolean)
+            mClientExternalIDUsed = Value
+        End Set
+    End Property
+
+    Public Property ClientGUIDUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.ClientGUIDUsed
+        Get
+            Return mClientGUIDUsed
+        End Get
+        Set(ByVal Value As Boolean)
+            mClientGUIDUsed = Value
+        End Set
+    End Property
+
+    Public Property ContactExternalIDUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.ContactExternalIDUsed
+        Get
+            Return mContactExternalIDUsed
+        End Get
+        Set(ByVal Value As Boolean)
+            mContactExternalIDUsed = Value
+        End Set
+    End Property
+
+    Public Property ContactGUIDUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.ContactGUIDUsed
+        Get
+            Return mContactGUIDUsed
+        End Get
+        Set(ByVal Value As Boolean)
+            mContactGUIDUsed = Value
+        End Set
+    End Property
+
+    Public Property IndicationFlagUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.IndicationFlagUsed
+        Get
+            Return mIndicationFlagUsed
+        End Get
+        Set(ByVal Value As Boolean)
+            mIndicationFlagUsed = Value
+        End Set
+    End Property
+
+    Public Property IndicationUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.IndicationUsed
+        Get
+            Return mIndicationUsed
+        End Get
+        Set(ByVal Value As Boolean)
+            mIndicationUsed = Value
+        End Set
+    End Property
+
+    Public Property TicketSync() As Boolean Implements LabTech.Interfaces.IControlCenter.TicketSync
+        Get
+            Return mTicketSync
+        End Get
+        Set(ByVal Value As Boolean)
+            mTicketSync = Value
+        End Set
+    End Property
+
+#End Region
+
+    Public Function FormMain() As System.Windows.Forms.Form Implements LabTech.Interfaces.IControlCenter.FormMain
+        Return Nothing
+    End Function
+
+    Public Function WindowsList() As System.Collections.Hashtable Implements LabTech.Interfaces.IControlCenter.WindowsList
+        Return Nothing
+    End Function
+
+    Public Sub AlertMessage(ByVal Message As String) Implements LabTech.Interfaces.IControlCenter.AlertMessage
+
+    End Sub
+
+
+    Public Sub LogMessage(ByVal LogMessage As String) Implements LabTech.Interfaces.IControlCenter.LogMessage
+
+    End Sub
+
+
+    Public Sub ReadProperty(ByRef Prop As LabTech.Interfaces.LabTechProperty) Implements LabTech.Interfaces.IControlCenter.ReadProperty
+        If Prop.Name = "" Then Exit Sub
+
+    End Sub
+
+    Public Sub WriteProperty(ByRef Prop As LabTech.Interfaces.LabTechProperty) Implements LabTech.Interfaces.IControlCenter.WriteProperty
+        If Prop.Name = "" Then Exit Sub
+
+    End Sub
+
+    Public Sub ReadStat(ByRef Stat As LabTech.Interfaces.LabTechStat) Implements LabTech.Interfaces.IControlCenter.ReadStat
+        If Stat.ComputerID < 1 Or Stat.Name = "" Then Exit Sub
+        Try
+
+        Catch e As Exception
+
+        End Try
+    End Sub
+
+    Public Sub WriteStat(ByRef Stat As LabTech.Interfaces.LabTechStat) Implements LabTech.Interfaces.IControlCenter.WriteStat
+        If Stat.ComputerID < 1 Or Stat.Name = "" Then Exit Sub
+        Try
+            objPlugin.objdbtmr.Execute("Insert Into ScriptStats (ComputerID,Name,Count) Values(" & Stat.ComputerID & "," & CheckString(Stat.Name, ",") & "," & Stat.Count & ") On Duplicate Key update Count=VALUES(Count)")
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Public Sub ReadState(ByRef State As LabTech.Interfaces.LabTechState) Implements LabTech.Interfaces.IControlCenter.ReadState
+        If State.ComputerID < 1 Or State.ScriptID < 1 Or State.Name = "" Then Exit Sub
+        Try
+            State.Value = objPlugin.objdbtmr.GetValue("Select Value From ScriptState Where ScriptID=" & State.ScriptID & " and ComputerID=" & State.ComputerID & " and Variable=" & CheckString(State.Name.ToLower, ";"), State.Value)
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Public Sub WriteState(ByRef State As LabTech.Interfaces.LabTechState) Implements LabTech.Interfaces.IControlCenter.WriteState
+        If State.ComputerID < 1 Or State.ScriptID < 1 Or State.Name = "" Then Exit Sub
+        Try
+            objPlugin.objdbtmr.Execute("Delete From ScriptState Where ScriptID=" & State.ScriptID & " and ComputerID=" & State.ComputerID & " and Variable=" & CheckString(State.Name.ToLower, ";"))
+            objPlugin.objdbtmr.Execute("Insert Into ScriptState Values(" & State.ScriptID & "," & State.ComputerID & "," & CheckString(State.Name.ToLower, ",") & CheckString(State.Value, ")"))
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+
+    Public Sub ReadExtraData(ByVal ID As Integer, ByRef Data As LabTech.Interfaces.LabTechExtraData) Implements LabTech.Interfaces.IControlCenter.ReadExtraData
+        If Data.ID < 1 Or ID < 1 Then Exit Sub
+        Try
+            Data.Value = objPlugin.objdbtmr.GetValue("Select Value From Extrafielddata where ID=" & ID & " And ExtraFieldID=" & Data.ID, "-9999")
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Public Sub WriteExtraData(ByVal ID As Integer, ByRef Data As LabTech.Interfaces.LabTechExtraData) Implements LabTech.Interfaces.IControlCenter.WriteExtraData
+        If Data.ID < 1 Or ID < 1 Then Exit Sub
+        Try
+            Dim SQL As String = "Insert Into extrafielddata (ID,ExtraFieldID,Value) Values("
+            SQL &= ID & ","
+            SQL &= Data.ID & ","
+            SQL &= CheckString(Data.Value, ")") & " on duplicate key update Value=Values(Value);"
+            objPlugin.objdbtmr.Execute(SQL)
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+
+    Public Function SendCommand(ByVal ComputerID As Integer, ByVal CmdID As Integer, ByVal Parameters As String) As Integer Implements LabTech.Interfaces.IControlCenter.SendCommand
+        If ComputerID < 1 Or CmdID < 1 Then Return -9999
+        Try
+            Return objPlugin.objdbtmr.ExecuteL("Insert Into commands (ComputerID, Command, Parameters, FastTalk) values ('" & ComputerID & "', '" & CmdID & "', '" & CheckString(Parameters, "") & "','0')")
+        Catch e As Exception
+
+        End Try
+    End Function
+
+    Public Function SQLConnection() As String Implements LabTech.Interfaces.IControlCenter.SQLConnection
+        Return ""
+    End Function
+
+    Public Function GetCommandOutput(ByVal CmdID As Integer) As String Implements LabTech.Interfaces.IControlCenter.GetCommandOutput
+        Try
+            Return objPlugin.objdbtmr.GetValue("Select IF(Status>2,Output,'Waiting') from commands Where CMDID=" & CmdID, "-9999")
+        Catch e As Exception
+
+        End Try
+    End Function
+
+    Public Function GetClient(ByVal ID As Integer) As LabTech.Interfaces.ClientInfo Implements LabTech.Interfaces.IControlCenter.GetClient
+        If ID < 1 Then Return Nothing
+        Return objPlugin.GetClientInfo(ID)
+    End Function
+
+    Public Function GetContact(ByVal ID As Integer) As LabTech.Interfaces.ContactInfo Implements LabTech.Interfaces.IControlCenter.GetContact
+        If ID < 1 Then Return Nothing
+        Return objPlugin.GetContactInfo(ID)
+    End Function
+
+    Public Function GetUser(ByVal ID As Integer) As LabTech.Interfaces.UserInfo Implements LabTech.Interfaces.IControlCenter.GetUser
+        If ID = 0 Then Return Nothing
+        Return objPlugin.GetUserInfo(ID)
+    End Function
+
+    Public Function GetTicket(ByVal ID As Integer) As LabTech.Interfaces.TicketInfo Implements LabTech.Interfaces.IControlCenter.GetTicket
+        If ID = 0 Then Return Nothing
+        Return objPlugin.GetTicketInfo(ID)
+    End Function
+
+    Public Function GetLocation(ByVal ID As Integer) As LabTech.Interfaces.LocationInfo Implements LabTech.Interfaces.IControlCenter.GetLocation
+        If ID = 0 Then Return Nothing
+        Return objPlugin.GetLocationInfo(ID)
+    End Function
+
+    Public Function GetComputer(ByVal ID As Integer) As LabTech.Interfaces.ComputerInfo Implements LabTech.Interfaces.IControlCenter.GetComputer
+        If ID = 0 Then Return Nothing
+        Return objPlugin.GetComputerInfo(ID)
+    End Function
+
+    Public Function GetGroup(ByVal ID As Integer) As LabTech.Interfaces.GroupInfo Implements LabTech.Interfaces.IControlCenter.GetGroup
+        If ID = 0 Then Return Nothing
+        Return objPlugin.GetGroupInfo(ID)
+    End Function
+
+    Public Function GetDevice(ByVal ID As Integer) As LabTech.Interfaces.DeviceInfo Implements LabTech.Interfaces.IControlCenter.GetDevice
+        If ID = 0 Then Return Nothing
+        Return objPlugin.GetDeviceInfo(ID)
+    End Function
+
+    Public Function GetSQL(ByVal SQL As String) As String Implements LabTech.Interfaces.IControlCenter.GetSQL
+        Try
+            Return objPlugin.objdbtmr.GetValue(SQL, "-9999")
+        Catch e As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Public Sub SetSQL(ByVal SQL As String) Implements LabTech.Interfaces.IControlCenter.SetSQL
+        Try
+            objPlugin.objdbtmr.Execute(SQL)
+        Catch e As Exception
+
+        End Try
+    End Sub
+
+    Public Function SetSQLWithID(ByVal SQL As String) As Integer Implements LabTech.Interfaces.IControlCenter.SetSQLWithID
+        Try
+            Return objPlugin.objdbtmr.ExecuteL(SQL)
+        Catch e As Exception
+
+        End Try
+    End Function
+
+    Public Sub QueueScript(ByVal ID As Integer, ByVal DataType As LabTech.Interfaces.IDDataTypes, ByVal ScriptID As Integer, ByVal Parameters As String, ByVal RunTime As Date, ByVal repeat As Boolean) Implements LabTech.Interfaces.IControlCenter.QueueScript
+
+    End Sub
+
+    Public Function SetClient(ByVal CI As LabTech.Interfaces.ClientInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetClient
+        Try
+            If CI.ClientID < 1 Then
+                Return False
+            End If
+
+            Dim SQL As String = "Update clients SET "
+            If CI.FirstName IsNot Nothing Then SQL &= "FirstName=" & CheckString(CI.FirstName, ",")
+            If CI.Name IsNot Nothing Then SQL &= "Name=" & CheckString(CI.Name, ",")
+            If CI.LastName IsNot Nothing Then SQL &= "LastName=" & CheckString(CI.LastName, ",")
+            If CI.Company IsNot Nothing Then SQL &= "Company=" & CheckString(CI.Company, ",")
+            If CI.Address1 IsNot Nothing Then SQL &= "Address1=" & CheckString(CI.Address1, ",")
+            If CI.Address2 IsNot Nothing Then SQL &= "Address2=" & CheckString(CI.Address2, ",")
+            If CI.City IsNot Nothing Then SQL &= "City=" & CheckString(CI.City, ",")
+            If CI.State IsNot Nothing Then SQL &= "State=" & CheckString(CI.State, ",")
+            If CI.Zipcode IsNot Nothing Then SQL &= "Zip=" & CheckString(CI.Zipcode, ",")
+            If CI.Country IsNot Nothing Then SQL &= "Country=" & CheckString(CI.Country, ",")
+            If CI.ExternalID <> -9999 Then SQL &= "ExternalID=" & CI.ExternalID & ","
+            If CI.Phone IsNot Nothing Then SQL &= "Phone=" & CheckString(CI.Phone, ",")
+            If CI.Fax IsNot Nothing Then SQL &= "Fax=" & CheckString(CI.Fax, ",")
+            If CI.GUID IsNot Nothing Then SQL &= "`GUID`=" & CheckString(CI.GUID, ",")
+            If CI.SupportMins <> -9999 Then SQL &= "SupportMins=" & CI.SupportMins & ","
+            If CI.Flags <> -9999 Then SQL &= "Flags=" & CI.Flags & ","
+            If CI.Comment IsNot Nothing Then SQL &= "Comment=" & CheckString(CI.Comment, " ")
+
+            SQL = SQL.TrimEnd(","c) & " Where ClientID=" & CI.ClientID
+            objPlugin.objdbtmr.Execute(SQL)
+
+            Try
+                For Each myPlugin As LabTech.Interfaces.IClient In objPlugin.ClientPlugin
+                Next myPlugin
+            Catch e As Exception
+
+            End Try
+        Catch e As Exception
+
+        End Try
+
+        Return True
+    End Function
+
+    Public Function SetContact(ByVal ci As LabTech.Interfaces.ContactInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetContact
+        Try
+            If ci.ContactID < 1 Then
+                Return False
+            End If
+
+            Dim SQL As String = "Update Contacts SET "
+            If ci.ClientID <> -9999 Then SQL &= "ClientID=" & ci.ClientID & ","
+            If ci.LocationID <> -9999 Then SQL &= "LocationID=" & ci.LocationID & ","
+            If ci.FirstName IsNot Nothing Then SQL &= "firstname=" & CheckString(ci.FirstName, ",")
+            If ci.LastName IsNot Nothing Then SQL &= "lastname=" & CheckString(ci.LastName, ",")
+            If ci.Address1 IsNot Nothing Then SQL &= "address1=" & CheckString(ci.Address1, ",")
+            If ci.Address2 IsNot Nothing Then SQL &= "address2=" & CheckString(ci.Address2, ",")
+            If ci.City IsNot Nothing Then SQL &= "city=" & CheckString(ci.City, ",")
+            If ci.State IsNot Nothing Then SQL &= "state=" & CheckString(ci.State, ",")
+            If ci.Zipcode IsNot Nothing Then SQL &= "zip=" & CheckString(ci.Zipcode, ",")
+            If ci.Phone IsNot Nothing Then SQL &= "phone=" & CheckString(ci.Phone, ",")
+            If ci.Cell IsNot Nothing Then SQL &= "cell=" & CheckString(ci.Cell, ",")
+            If ci.Fax IsNot Nothing Then SQL &= "fax=" & CheckString(ci.Fax, ",")
+            If ci.Pager IsNot Nothing Then SQL &= "pager=" & CheckString(ci.Pager, ",")
+            If ci.Email IsNot Nothing Then SQL &= "email=" & CheckString(ci.Email, ",")
+            If ci.MSN IsNot Nothing Then SQL &= "msn=" & CheckString(ci.MSN, ",")
+            If ci.ExternalID <> -9999 Then SQL &= "ExternalID=" & ci.ExternalID & ","
+            If ci.AIM IsNot Nothing Then SQL &= "aim=" & CheckString(ci.AIM, ",")
+            If ci.ICQ IsNot Nothing Then SQL &= "icq=" & CheckString(ci.ICQ, ",")
+            If ci.NetBiosName IsNot Nothing Then SQL &= "netbiosname=" & CheckString(ci.NetBiosName, " ")
+
+            SQL = SQL.TrimEnd(","c) & " WHERE ContactID=" & ci.ContactID
+            objPlugin.objdbtmr.Execute(SQL)
+
+            Try
+                For Each myPlugin As LabTech.Interfaces.IContact In objPlugin.ContactPlugin
+                Next myPlugin
+            Catch e As Exception
+
+            End Try
+
+            Return True
+
+        Catch e As Exception
+
+        End Try
+    End Function
+
+    Public Function SetTicket(ByVal Ticket As LabTech.Interfaces.TicketInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetTicket
+        Dim SQL As String = "Update Tickets set "
+        If Ticket.Priority <> -9999 Then SQL &= "Priority=" & Ticket.Priority & ","
+        If Ticket.ClientID <> -9999 Then SQL &= "ClientID=" & Ticket.ClientID & ","
+        If Ticket.LocationID <> -9999 Then SQL &= "LocationID=" & Ticket.LocationID & ","
+        If Ticket.Level <> -9999 Then SQL &= "Level=" & Ticket.Level & ","
+        If Ticket.ExternalID <> -9999 Then SQL &= "ExternalID=" & Ticket.ExternalID & ","
+        If Ticket.ComputerID <> -9999 Then SQL &= "ComputerID=" & Ticket.ComputerID & ","
+        If Ticket.Category <> -9999 Then SQL &= "Category=" & Ticket.Category & ","
+        If Ticket.ProjectID <> -9999 Then SQL &= "ProjectID=" & Ticket.ProjectID & ","
+        If Ticket.DueDate > Ticket.StartedDate Then SQL &= "DueDate=" & CheckString(Ticket.DueDate.ToString("yyyy-MM-dd HH:mm:ss"), ",")
+        If Ticket.Subject IsNot Nothing Then SQL &= "Subject=" & CheckString(Ticket.Subject, ",")
+        If Ticket.RequestorEmail IsNot Nothing Then SQL &= "RequestorEmail=" & CheckString(Ticket.RequestorEmail, ",")
+        If Ticket.CCEmail IsNot Nothing Then SQL &= "CCEmail=" & CheckString(Ticket.CCEmail, " ")
+
+
+        SQL = SQL.TrimEnd(","c) & " where TicketID=" & Ticket.TicketID
+        objPlugin.objdbtmr.Execute(SQL)
+
+        Return False
+    End Function
+
+    Public Function SetLocation(ByVal Location As LabTech.Interfaces.LocationInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetLocation
+        Try
+            For Each myPlugin As LabTech.Interfaces.IClient In objPlugin.ClientPlugin
+            Next myPlugin
+        Catch e As Exception
+
+        End Try
+        Return False
+    End Function
+
+    Public Function SetComputer(ByVal Computer As LabTech.Interfaces.ComputerInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetComputer
+
+        Return False
+    End Function
+
+    Public Function SetGroup(ByVal Group As LabTech.Interfaces.GroupInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetGroup
+
+        Return False
+    End Function
+
+    Public Function SetDevice(ByVal Device As LabTech.Interfaces.DeviceInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetDevice
+
+        Return False
+    End Function
+
+    Public Function GetID(ByVal Name As String, ByVal DataType As LabTech.Interfaces.IDDataTypes, ByVal StrictMode As Boolean) As Integer Implements LabTech.Interfaces.IControlCenter.GetID
+        If Name = "" Then Return -9999
+        Try
+            Dim cil As String = " Like "
+            If StrictMode Then
+                cil = " = "
+            End If
+            Select Case DataType
+                Case LabTech.Interfaces.IDDataTypes.typeClient
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ClientID From Clients Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeComputer
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ComputerID From Computers Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeContact
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ContactID From Contacts Where lastName" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeCustomCommand
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From Customcommands Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeGroup
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select GroupID From mastergroups Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeLocation
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select LocationID From Locations Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeSchedule
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ScheduleID From Schedules Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeScript
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ScriptID From Scripts Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeSensorCheck
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select SensID From SensorChecks Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeSupplierOrderTemplate
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select TemplateID From Templates Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeTicket
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select TicketID From Tickets Where Subject" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeToolboxApplication
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select AppID From AvailableApps Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeUser
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select UserID From Users Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeCultureClient
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=1 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeCultureLocation
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=2 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeCultureContact
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=3 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeCultureDevice
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=4 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeCultureComputer
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=5 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                Case LabTech.Interfaces.IDDataTypes.typeCultureTicket
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=6 and Name" & cil & CheckString(Name, ";"), "-9999"))
+            End Select
+        Catch e As Exception
+
+        End Try
+    End Function
+
+
+    Public Function GetDataSet(ByVal SQL As String) As System.Data.DataSet Implements LabTech.Interfaces.IControlCenter.GetDataSet
+        Try
+            Dim ds As DataSet = objPlugin.objdbtmr.ExecuteDataTable(SQL)
+            Return ds
+        Catch e As Exception
+            Return Nothing
+        End Try
+    End Function
+
+
+    Public Function GetValues(ByVal SQL As String) As System.Collections.ArrayList Implements LabTech.Interfaces.IControlCenter.GetValues
+        Try
+            Return objPlugin.objdbtmr.GetValues(SQL)
+        Catch e As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function GetReadingView(ByVal ID As Integer, ByVal HTML As Boolean) As String Implements LabTech.Interfaces.IControlCenter.GetReadingView
+        Return ""
+    End Function
+End Class

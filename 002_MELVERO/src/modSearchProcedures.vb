@@ -1,0 +1,61 @@
+Imports System.Data
+Imports MySql.Data.MySqlClient
+Imports MySql.Data
+''' <summary>
+''' Each search builds a literal CALL with the same argument order: search text, page, page size,
+''' then the current user's ID, so the procedure can limit rows to what that user may see.
+''' </summary>
+Module modSearchProcedures
+
+	Friend Function ClientSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
+		Dim S As String
+		' The search text sits inside single quotes, so it is escaped first; an unescaped quote
+		' would end the literal early. A null search is sent as an empty string. Page and PageSize
+		' are integers and go in unquoted.
+		S = "call sp_ClientSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(S)
+	End Function
+
+	Friend Function ComputerSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
+		Dim S As String
+		S = "call sp_ComputerSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(S)
+	End Function
+
+	Friend Function ContactSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
+		Dim S As String
+		S = "call sp_ContactSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(S)
+	End Function
+
+	Friend Function LocationSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
+		Dim S As String
+		S = "call sp_LocationSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(S)
+	End Function
+
+	Friend Function NetworkDeviceSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
+		Dim S As String
+		S = "call sp_NetworkDeviceSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(S)
+	End Function
+
+	Friend Function PasswordSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
+		Dim S As String
+		S = "call sp_PasswordSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(S)
+	End Function
+
+	Friend Function ProductkeySimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
+		Dim S As String
+		S = "call sp_ProductkeySimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(S)
+	End Function
+
+	Friend Function TicketSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
+		Dim S As String
+		S = "call sp_TicketSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(S)
+	End Function
+
+End Module
