@@ -16,4 +16,3 @@ Imports System.Runtime.InteropServices
 <Assembly: ComVisible(True)>
 
 <Assembly: AssemblyDelaySign(False)> 
-<Assembly: AssemblyKeyName("MELVERO - Key")> 

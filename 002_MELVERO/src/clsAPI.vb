@@ -40,8 +40,8 @@ Public Class clsAPI
     ''' Runs as the host process's own session with fixed credentials. The host object must also
     ''' implement IControlCenter, or CType throws InvalidCastException.
     ''' </summary>
-    Public Function Login(ByVal objhost As LabTech.Interfaces.IDatabaseAgent) As Boolean
-        m_objDB = New clsDB(CType(objhost, LabTech.Interfaces.IControlCenter).SQLConnection, "root", "password")
+    Public Function Login(ByVal objhost As EvvaLin.Interfaces.IDatabaseAgent) As Boolean
+        m_objDB = New clsDB(CType(objhost, EvvaLin.Interfaces.IControlCenter).SQLConnection, "root", "password")
         If m_objDB.Open Then
             m_UserName = "root"
             Initialize()
@@ -52,7 +52,7 @@ Public Class clsAPI
     ''' <summary>
     ''' Takes the connection string from the host and the web login from the host's entry assembly.
     ''' </summary>
-    Public Function Login(ByVal objhost As LabTech.Interfaces.IControlCenter) As Boolean
+    Public Function Login(ByVal objhost As EvvaLin.Interfaces.IControlCenter) As Boolean
         Dim connString As String = objhost.SQLConnection
         'http support
         Dim userName As String = CStr(System.Reflection.Assembly.GetEntryAssembly.GetType("LTClient.modMain").GetField("objConfig", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Static).GetValue(System.Reflection.Assembly.GetEntryAssembly).WebUserName)

@@ -3,12 +3,12 @@ Option Explicit On
 
 Imports System.Text.RegularExpressions
 
-Imports LabTech.Interfaces
+Imports EvvaLin.Interfaces
 Imports MySql.Data
 Imports MySql.Data.MySqlClient
 
 Friend Class clsAgenthost
-    Implements LabTech.Interfaces.IControlCenter
+    Implements EvvaLin.Interfaces.IControlCenter
 
 #Region "Declarations and things"
     Private mIndicationUsed As Boolean
@@ -20,7 +20,7 @@ Friend Class clsAgenthost
     Private mTicketSync As Boolean
 
 
-    Public Property ClientExternalIDUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.ClientExternalIDUsed
+    Public Property ClientExternalIDUsed() As Boolean Implements EvvaLin.Interfaces.IControlCenter.ClientExternalIDUsed
         Get
             Return mClientExternalIDUsed
         End Get
@@ -29,7 +29,7 @@ Friend Class clsAgenthost
         End Set
     End Property
 
-    Public Property ClientGUIDUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.ClientGUIDUsed
+    Public Property ClientGUIDUsed() As Boolean Implements EvvaLin.Interfaces.IControlCenter.ClientGUIDUsed
         Get
             Return mClientGUIDUsed
         End Get
@@ -38,7 +38,7 @@ Friend Class clsAgenthost
         End Set
     End Property
 
-    Public Property ContactExternalIDUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.ContactExternalIDUsed
+    Public Property ContactExternalIDUsed() As Boolean Implements EvvaLin.Interfaces.IControlCenter.ContactExternalIDUsed
         Get
             Return mContactExternalIDUsed
         End Get
@@ -47,7 +47,7 @@ Friend Class clsAgenthost
         End Set
     End Property
 
-    Public Property ContactGUIDUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.ContactGUIDUsed
+    Public Property ContactGUIDUsed() As Boolean Implements EvvaLin.Interfaces.IControlCenter.ContactGUIDUsed
         Get
             Return mContactGUIDUsed
         End Get
@@ -56,7 +56,7 @@ Friend Class clsAgenthost
         End Set
     End Property
 
-    Public Property IndicationFlagUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.IndicationFlagUsed
+    Public Property IndicationFlagUsed() As Boolean Implements EvvaLin.Interfaces.IControlCenter.IndicationFlagUsed
         Get
             Return mIndicationFlagUsed
         End Get
@@ -65,7 +65,7 @@ Friend Class clsAgenthost
         End Set
     End Property
 
-    Public Property IndicationUsed() As Boolean Implements LabTech.Interfaces.IControlCenter.IndicationUsed
+    Public Property IndicationUsed() As Boolean Implements EvvaLin.Interfaces.IControlCenter.IndicationUsed
         Get
             Return mIndicationUsed
         End Get
@@ -74,7 +74,7 @@ Friend Class clsAgenthost
         End Set
     End Property
 
-    Public Property TicketSync() As Boolean Implements LabTech.Interfaces.IControlCenter.TicketSync
+    Public Property TicketSync() As Boolean Implements EvvaLin.Interfaces.IControlCenter.TicketSync
         Get
             Return mTicketSync
         End Get
@@ -85,35 +85,35 @@ Friend Class clsAgenthost
 
 #End Region
 
-    Public Function FormMain() As System.Windows.Forms.Form Implements LabTech.Interfaces.IControlCenter.FormMain
+    Public Function FormMain() As System.Windows.Forms.Form Implements EvvaLin.Interfaces.IControlCenter.FormMain
         Return Nothing
     End Function
 
-    Public Function WindowsList() As System.Collections.Hashtable Implements LabTech.Interfaces.IControlCenter.WindowsList
+    Public Function WindowsList() As System.Collections.Hashtable Implements EvvaLin.Interfaces.IControlCenter.WindowsList
         Return Nothing
     End Function
 
-    Public Sub AlertMessage(ByVal Message As String) Implements LabTech.Interfaces.IControlCenter.AlertMessage
+    Public Sub AlertMessage(ByVal Message As String) Implements EvvaLin.Interfaces.IControlCenter.AlertMessage
 
     End Sub
 
 
-    Public Sub LogMessage(ByVal LogMessage As String) Implements LabTech.Interfaces.IControlCenter.LogMessage
+    Public Sub LogMessage(ByVal LogMessage As String) Implements EvvaLin.Interfaces.IControlCenter.LogMessage
 
     End Sub
 
 
-    Public Sub ReadProperty(ByRef Prop As LabTech.Interfaces.LabTechProperty) Implements LabTech.Interfaces.IControlCenter.ReadProperty
+    Public Sub ReadProperty(ByRef Prop As EvvaLin.Interfaces.EvvaLinProperty) Implements EvvaLin.Interfaces.IControlCenter.ReadProperty
         If Prop.Name = "" Then Exit Sub
 
     End Sub
 
-    Public Sub WriteProperty(ByRef Prop As LabTech.Interfaces.LabTechProperty) Implements LabTech.Interfaces.IControlCenter.WriteProperty
+    Public Sub WriteProperty(ByRef Prop As EvvaLin.Interfaces.EvvaLinProperty) Implements EvvaLin.Interfaces.IControlCenter.WriteProperty
         If Prop.Name = "" Then Exit Sub
 
     End Sub
 
-    Public Sub ReadStat(ByRef Stat As LabTech.Interfaces.LabTechStat) Implements LabTech.Interfaces.IControlCenter.ReadStat
+    Public Sub ReadStat(ByRef Stat As EvvaLin.Interfaces.EvvaLinStat) Implements EvvaLin.Interfaces.IControlCenter.ReadStat
         If Stat.ComputerID < 1 Or Stat.Name = "" Then Exit Sub
         Try
 
@@ -122,7 +122,7 @@ Friend Class clsAgenthost
         End Try
     End Sub
 
-    Public Sub WriteStat(ByRef Stat As LabTech.Interfaces.LabTechStat) Implements LabTech.Interfaces.IControlCenter.WriteStat
+    Public Sub WriteStat(ByRef Stat As EvvaLin.Interfaces.EvvaLinStat) Implements EvvaLin.Interfaces.IControlCenter.WriteStat
         If Stat.ComputerID < 1 Or Stat.Name = "" Then Exit Sub
         Try
             objPlugin.objdbtmr.Execute("Insert Into ScriptStats (ComputerID,Name,Count) Values(" & Stat.ComputerID & "," & CheckString(Stat.Name, ",") & "," & Stat.Count & ") On Duplicate Key update Count=VALUES(Count)")
@@ -131,7 +131,7 @@ Friend Class clsAgenthost
         End Try
     End Sub
 
-    Public Sub ReadState(ByRef State As LabTech.Interfaces.LabTechState) Implements LabTech.Interfaces.IControlCenter.ReadState
+    Public Sub ReadState(ByRef State As EvvaLin.Interfaces.EvvaLinState) Implements EvvaLin.Interfaces.IControlCenter.ReadState
         If State.ComputerID < 1 Or State.ScriptID < 1 Or State.Name = "" Then Exit Sub
         Try
             State.Value = objPlugin.objdbtmr.GetValue("Select Value From ScriptState Where ScriptID=" & State.ScriptID & " and ComputerID=" & State.ComputerID & " and Variable=" & CheckString(State.Name.ToLower, ";"), State.Value)
@@ -140,7 +140,7 @@ Friend Class clsAgenthost
         End Try
     End Sub
 
-    Public Sub WriteState(ByRef State As LabTech.Interfaces.LabTechState) Implements LabTech.Interfaces.IControlCenter.WriteState
+    Public Sub WriteState(ByRef State As EvvaLin.Interfaces.EvvaLinState) Implements EvvaLin.Interfaces.IControlCenter.WriteState
         If State.ComputerID < 1 Or State.ScriptID < 1 Or State.Name = "" Then Exit Sub
         Try
             objPlugin.objdbtmr.Execute("Delete From ScriptState Where ScriptID=" & State.ScriptID & " and ComputerID=" & State.ComputerID & " and Variable=" & CheckString(State.Name.ToLower, ";"))
@@ -151,7 +151,7 @@ Friend Class clsAgenthost
     End Sub
 
 
-    Public Sub ReadExtraData(ByVal ID As Integer, ByRef Data As LabTech.Interfaces.LabTechExtraData) Implements LabTech.Interfaces.IControlCenter.ReadExtraData
+    Public Sub ReadExtraData(ByVal ID As Integer, ByRef Data As EvvaLin.Interfaces.EvvaLinExtraData) Implements EvvaLin.Interfaces.IControlCenter.ReadExtraData
         If Data.ID < 1 Or ID < 1 Then Exit Sub
         Try
             Data.Value = objPlugin.objdbtmr.GetValue("Select Value From Extrafielddata where ID=" & ID & " And ExtraFieldID=" & Data.ID, "-9999")
@@ -160,7 +160,7 @@ Friend Class clsAgenthost
         End Try
     End Sub
 
-    Public Sub WriteExtraData(ByVal ID As Integer, ByRef Data As LabTech.Interfaces.LabTechExtraData) Implements LabTech.Interfaces.IControlCenter.WriteExtraData
+    Public Sub WriteExtraData(ByVal ID As Integer, ByRef Data As EvvaLin.Interfaces.EvvaLinExtraData) Implements EvvaLin.Interfaces.IControlCenter.WriteExtraData
         If Data.ID < 1 Or ID < 1 Then Exit Sub
         Try
             Dim SQL As String = "Insert Into extrafielddata (ID,ExtraFieldID,Value) Values("
@@ -174,7 +174,7 @@ Friend Class clsAgenthost
     End Sub
 
 
-    Public Function SendCommand(ByVal ComputerID As Integer, ByVal CmdID As Integer, ByVal Parameters As String) As Integer Implements LabTech.Interfaces.IControlCenter.SendCommand
+    Public Function SendCommand(ByVal ComputerID As Integer, ByVal CmdID As Integer, ByVal Parameters As String) As Integer Implements EvvaLin.Interfaces.IControlCenter.SendCommand
         If ComputerID < 1 Or CmdID < 1 Then Return -9999
         Try
             Return objPlugin.objdbtmr.ExecuteL("Insert Into commands (ComputerID, Command, Parameters, FastTalk) values ('" & ComputerID & "', '" & CmdID & "', '" & CheckString(Parameters, "") & "','0')")
@@ -183,11 +183,11 @@ Friend Class clsAgenthost
         End Try
     End Function
 
-    Public Function SQLConnection() As String Implements LabTech.Interfaces.IControlCenter.SQLConnection
+    Public Function SQLConnection() As String Implements EvvaLin.Interfaces.IControlCenter.SQLConnection
         Return ""
     End Function
 
-    Public Function GetCommandOutput(ByVal CmdID As Integer) As String Implements LabTech.Interfaces.IControlCenter.GetCommandOutput
+    Public Function GetCommandOutput(ByVal CmdID As Integer) As String Implements EvvaLin.Interfaces.IControlCenter.GetCommandOutput
         Try
             Return objPlugin.objdbtmr.GetValue("Select IF(Status>2,Output,'Waiting') from commands Where CMDID=" & CmdID, "-9999")
         Catch e As Exception
@@ -195,47 +195,47 @@ Friend Class clsAgenthost
         End Try
     End Function
 
-    Public Function GetClient(ByVal ID As Integer) As LabTech.Interfaces.ClientInfo Implements LabTech.Interfaces.IControlCenter.GetClient
+    Public Function GetClient(ByVal ID As Integer) As EvvaLin.Interfaces.ClientInfo Implements EvvaLin.Interfaces.IControlCenter.GetClient
         If ID < 1 Then Return Nothing
         Return objPlugin.GetClientInfo(ID)
     End Function
 
-    Public Function GetContact(ByVal ID As Integer) As LabTech.Interfaces.ContactInfo Implements LabTech.Interfaces.IControlCenter.GetContact
+    Public Function GetContact(ByVal ID As Integer) As EvvaLin.Interfaces.ContactInfo Implements EvvaLin.Interfaces.IControlCenter.GetContact
         If ID < 1 Then Return Nothing
         Return objPlugin.GetContactInfo(ID)
     End Function
 
-    Public Function GetUser(ByVal ID As Integer) As LabTech.Interfaces.UserInfo Implements LabTech.Interfaces.IControlCenter.GetUser
+    Public Function GetUser(ByVal ID As Integer) As EvvaLin.Interfaces.UserInfo Implements EvvaLin.Interfaces.IControlCenter.GetUser
         If ID = 0 Then Return Nothing
         Return objPlugin.GetUserInfo(ID)
     End Function
 
-    Public Function GetTicket(ByVal ID As Integer) As LabTech.Interfaces.TicketInfo Implements LabTech.Interfaces.IControlCenter.GetTicket
+    Public Function GetTicket(ByVal ID As Integer) As EvvaLin.Interfaces.TicketInfo Implements EvvaLin.Interfaces.IControlCenter.GetTicket
         If ID = 0 Then Return Nothing
         Return objPlugin.GetTicketInfo(ID)
     End Function
 
-    Public Function GetLocation(ByVal ID As Integer) As LabTech.Interfaces.LocationInfo Implements LabTech.Interfaces.IControlCenter.GetLocation
+    Public Function GetLocation(ByVal ID As Integer) As EvvaLin.Interfaces.LocationInfo Implements EvvaLin.Interfaces.IControlCenter.GetLocation
         If ID = 0 Then Return Nothing
         Return objPlugin.GetLocationInfo(ID)
     End Function
 
-    Public Function GetComputer(ByVal ID As Integer) As LabTech.Interfaces.ComputerInfo Implements LabTech.Interfaces.IControlCenter.GetComputer
+    Public Function GetComputer(ByVal ID As Integer) As EvvaLin.Interfaces.ComputerInfo Implements EvvaLin.Interfaces.IControlCenter.GetComputer
         If ID = 0 Then Return Nothing
         Return objPlugin.GetComputerInfo(ID)
     End Function
 
-    Public Function GetGroup(ByVal ID As Integer) As LabTech.Interfaces.GroupInfo Implements LabTech.Interfaces.IControlCenter.GetGroup
+    Public Function GetGroup(ByVal ID As Integer) As EvvaLin.Interfaces.GroupInfo Implements EvvaLin.Interfaces.IControlCenter.GetGroup
         If ID = 0 Then Return Nothing
         Return objPlugin.GetGroupInfo(ID)
     End Function
 
-    Public Function GetDevice(ByVal ID As Integer) As LabTech.Interfaces.DeviceInfo Implements LabTech.Interfaces.IControlCenter.GetDevice
+    Public Function GetDevice(ByVal ID As Integer) As EvvaLin.Interfaces.DeviceInfo Implements EvvaLin.Interfaces.IControlCenter.GetDevice
         If ID = 0 Then Return Nothing
         Return objPlugin.GetDeviceInfo(ID)
     End Function
 
-    Public Function GetSQL(ByVal SQL As String) As String Implements LabTech.Interfaces.IControlCenter.GetSQL
+    Public Function GetSQL(ByVal SQL As String) As String Implements EvvaLin.Interfaces.IControlCenter.GetSQL
         Try
             Return objPlugin.objdbtmr.GetValue(SQL, "-9999")
         Catch e As Exception
@@ -243,7 +243,7 @@ Friend Class clsAgenthost
         End Try
     End Function
 
-    Public Sub SetSQL(ByVal SQL As String) Implements LabTech.Interfaces.IControlCenter.SetSQL
+    Public Sub SetSQL(ByVal SQL As String) Implements EvvaLin.Interfaces.IControlCenter.SetSQL
         Try
             objPlugin.objdbtmr.Execute(SQL)
         Catch e As Exception
@@ -251,7 +251,7 @@ Friend Class clsAgenthost
         End Try
     End Sub
 
-    Public Function SetSQLWithID(ByVal SQL As String) As Integer Implements LabTech.Interfaces.IControlCenter.SetSQLWithID
+    Public Function SetSQLWithID(ByVal SQL As String) As Integer Implements EvvaLin.Interfaces.IControlCenter.SetSQLWithID
         Try
             Return objPlugin.objdbtmr.ExecuteL(SQL)
         Catch e As Exception
@@ -259,11 +259,11 @@ Friend Class clsAgenthost
         End Try
     End Function
 
-    Public Sub QueueScript(ByVal ID As Integer, ByVal DataType As LabTech.Interfaces.IDDataTypes, ByVal ScriptID As Integer, ByVal Parameters As String, ByVal RunTime As Date, ByVal repeat As Boolean) Implements LabTech.Interfaces.IControlCenter.QueueScript
+    Public Sub QueueScript(ByVal ID As Integer, ByVal DataType As EvvaLin.Interfaces.IDDataTypes, ByVal ScriptID As Integer, ByVal Parameters As String, ByVal RunTime As Date, ByVal repeat As Boolean) Implements EvvaLin.Interfaces.IControlCenter.QueueScript
 
     End Sub
 
-    Public Function SetClient(ByVal CI As LabTech.Interfaces.ClientInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetClient
+    Public Function SetClient(ByVal CI As EvvaLin.Interfaces.ClientInfo) As Boolean Implements EvvaLin.Interfaces.IControlCenter.SetClient
         Try
             If CI.ClientID < 1 Then
                 Return False
@@ -292,7 +292,7 @@ Friend Class clsAgenthost
             objPlugin.objdbtmr.Execute(SQL)
 
             Try
-                For Each myPlugin As LabTech.Interfaces.IClient In objPlugin.ClientPlugin
+                For Each myPlugin As EvvaLin.Interfaces.IClient In objPlugin.ClientPlugin
                 Next myPlugin
             Catch e As Exception
 
@@ -304,7 +304,7 @@ Friend Class clsAgenthost
         Return True
     End Function
 
-    Public Function SetContact(ByVal ci As LabTech.Interfaces.ContactInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetContact
+    Public Function SetContact(ByVal ci As EvvaLin.Interfaces.ContactInfo) As Boolean Implements EvvaLin.Interfaces.IControlCenter.SetContact
         Try
             If ci.ContactID < 1 Then
                 Return False
@@ -335,7 +335,7 @@ Friend Class clsAgenthost
             objPlugin.objdbtmr.Execute(SQL)
 
             Try
-                For Each myPlugin As LabTech.Interfaces.IContact In objPlugin.ContactPlugin
+                For Each myPlugin As EvvaLin.Interfaces.IContact In objPlugin.ContactPlugin
                 Next myPlugin
             Catch e As Exception
 
@@ -348,7 +348,7 @@ Friend Class clsAgenthost
         End Try
     End Function
 
-    Public Function SetTicket(ByVal Ticket As LabTech.Interfaces.TicketInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetTicket
+    Public Function SetTicket(ByVal Ticket As EvvaLin.Interfaces.TicketInfo) As Boolean Implements EvvaLin.Interfaces.IControlCenter.SetTicket
         Dim SQL As String = "Update Tickets set "
         If Ticket.Priority <> -9999 Then SQL &= "Priority=" & Ticket.Priority & ","
         If Ticket.ClientID <> -9999 Then SQL &= "ClientID=" & Ticket.ClientID & ","
@@ -370,9 +370,9 @@ Friend Class clsAgenthost
         Return False
     End Function
 
-    Public Function SetLocation(ByVal Location As LabTech.Interfaces.LocationInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetLocation
+    Public Function SetLocation(ByVal Location As EvvaLin.Interfaces.LocationInfo) As Boolean Implements EvvaLin.Interfaces.IControlCenter.SetLocation
         Try
-            For Each myPlugin As LabTech.Interfaces.IClient In objPlugin.ClientPlugin
+            For Each myPlugin As EvvaLin.Interfaces.IClient In objPlugin.ClientPlugin
             Next myPlugin
         Catch e As Exception
 
@@ -380,22 +380,22 @@ Friend Class clsAgenthost
         Return False
     End Function
 
-    Public Function SetComputer(ByVal Computer As LabTech.Interfaces.ComputerInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetComputer
+    Public Function SetComputer(ByVal Computer As EvvaLin.Interfaces.ComputerInfo) As Boolean Implements EvvaLin.Interfaces.IControlCenter.SetComputer
 
         Return False
     End Function
 
-    Public Function SetGroup(ByVal Group As LabTech.Interfaces.GroupInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetGroup
+    Public Function SetGroup(ByVal Group As EvvaLin.Interfaces.GroupInfo) As Boolean Implements EvvaLin.Interfaces.IControlCenter.SetGroup
 
         Return False
     End Function
 
-    Public Function SetDevice(ByVal Device As LabTech.Interfaces.DeviceInfo) As Boolean Implements LabTech.Interfaces.IControlCenter.SetDevice
+    Public Function SetDevice(ByVal Device As EvvaLin.Interfaces.DeviceInfo) As Boolean Implements EvvaLin.Interfaces.IControlCenter.SetDevice
 
         Return False
     End Function
 
-    Public Function GetID(ByVal Name As String, ByVal DataType As LabTech.Interfaces.IDDataTypes, ByVal StrictMode As Boolean) As Integer Implements LabTech.Interfaces.IControlCenter.GetID
+    Public Function GetID(ByVal Name As String, ByVal DataType As EvvaLin.Interfaces.IDDataTypes, ByVal StrictMode As Boolean) As Integer Implements EvvaLin.Interfaces.IControlCenter.GetID
         If Name = "" Then Return -9999
         Try
             Dim cil As String = " Like "
@@ -403,43 +403,43 @@ Friend Class clsAgenthost
                 cil = " = "
             End If
             Select Case DataType
-                Case LabTech.Interfaces.IDDataTypes.typeClient
+                Case EvvaLin.Interfaces.IDDataTypes.typeClient
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ClientID From Clients Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeComputer
+                Case EvvaLin.Interfaces.IDDataTypes.typeComputer
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ComputerID From Computers Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeContact
+                Case EvvaLin.Interfaces.IDDataTypes.typeContact
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ContactID From Contacts Where lastName" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeCustomCommand
+                Case EvvaLin.Interfaces.IDDataTypes.typeCustomCommand
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ID From Customcommands Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeGroup
+                Case EvvaLin.Interfaces.IDDataTypes.typeGroup
                     Return CInt(objPlugin.objdbtmr.GetValue("Select GroupID From mastergroups Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeLocation
+                Case EvvaLin.Interfaces.IDDataTypes.typeLocation
                     Return CInt(objPlugin.objdbtmr.GetValue("Select LocationID From Locations Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeSchedule
+                Case EvvaLin.Interfaces.IDDataTypes.typeSchedule
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ScheduleID From Schedules Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeScript
+                Case EvvaLin.Interfaces.IDDataTypes.typeScript
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ScriptID From Scripts Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeSensorCheck
+                Case EvvaLin.Interfaces.IDDataTypes.typeSensorCheck
                     Return CInt(objPlugin.objdbtmr.GetValue("Select SensID From SensorChecks Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeSupplierOrderTemplate
+                Case EvvaLin.Interfaces.IDDataTypes.typeSupplierOrderTemplate
                     Return CInt(objPlugin.objdbtmr.GetValue("Select TemplateID From Templates Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeTicket
+                Case EvvaLin.Interfaces.IDDataTypes.typeTicket
                     Return CInt(objPlugin.objdbtmr.GetValue("Select TicketID From Tickets Where Subject" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeToolboxApplication
+                Case EvvaLin.Interfaces.IDDataTypes.typeToolboxApplication
                     Return CInt(objPlugin.objdbtmr.GetValue("Select AppID From AvailableApps Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeUser
+                Case EvvaLin.Interfaces.IDDataTypes.typeUser
                     Return CInt(objPlugin.objdbtmr.GetValue("Select UserID From Users Where Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeCultureClient
+                Case EvvaLin.Interfaces.IDDataTypes.typeCultureClient
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=1 and Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeCultureLocation
+                Case EvvaLin.Interfaces.IDDataTypes.typeCultureLocation
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=2 and Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeCultureContact
+                Case EvvaLin.Interfaces.IDDataTypes.typeCultureContact
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=3 and Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeCultureDevice
+                Case EvvaLin.Interfaces.IDDataTypes.typeCultureDevice
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=4 and Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeCultureComputer
+                Case EvvaLin.Interfaces.IDDataTypes.typeCultureComputer
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=5 and Name" & cil & CheckString(Name, ";"), "-9999"))
-                Case LabTech.Interfaces.IDDataTypes.typeCultureTicket
+                Case EvvaLin.Interfaces.IDDataTypes.typeCultureTicket
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=6 and Name" & cil & CheckString(Name, ";"), "-9999"))
             End Select
         Catch e As Exception
@@ -448,7 +448,7 @@ Friend Class clsAgenthost
     End Function
 
 
-    Public Function GetDataSet(ByVal SQL As String) As System.Data.DataSet Implements LabTech.Interfaces.IControlCenter.GetDataSet
+    Public Function GetDataSet(ByVal SQL As String) As System.Data.DataSet Implements EvvaLin.Interfaces.IControlCenter.GetDataSet
         Try
             Dim ds As DataSet = objPlugin.objdbtmr.ExecuteDataTable(SQL)
             Return ds
@@ -458,7 +458,7 @@ Friend Class clsAgenthost
     End Function
 
 
-    Public Function GetValues(ByVal SQL As String) As System.Collections.ArrayList Implements LabTech.Interfaces.IControlCenter.GetValues
+    Public Function GetValues(ByVal SQL As String) As System.Collections.ArrayList Implements EvvaLin.Interfaces.IControlCenter.GetValues
         Try
             Return objPlugin.objdbtmr.GetValues(SQL)
         Catch e As Exception
@@ -466,7 +466,7 @@ Friend Class clsAgenthost
         End Try
     End Function
 
-    Public Function GetReadingView(ByVal ID As Integer, ByVal HTML As Boolean) As String Implements LabTech.Interfaces.IControlCenter.GetReadingView
+    Public Function GetReadingView(ByVal ID As Integer, ByVal HTML As Boolean) As String Implements EvvaLin.Interfaces.IControlCenter.GetReadingView
         Return ""
     End Function
 End Class

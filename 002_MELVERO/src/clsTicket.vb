@@ -46,7 +46,7 @@ Public Class clsTicket
     Public ReadOnly Property [DataSet](Optional ByVal UserID As Integer = 0, Optional ByVal Priority As Integer = 0, Optional ByVal Status As Integer = 0, Optional ByVal Level As Integer = 0, Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As DataSet
         Get
             ' Each read calls getTicketsDS again. The zero defaults are passed through unchanged.
-            Return getTicketsDS(m_objdb, UserID, Priority, Status, Level, Count, Start)
+            Return modTicket.getTicketsDS(m_objdb, UserID, Priority, Status, Level, Count, Start)
         End Get
     End Property
 

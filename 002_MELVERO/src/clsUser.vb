@@ -253,7 +253,7 @@ Imports System.Collections
             Else
                 sLimit = ""
             End If
-            Return getTicketsA(m_objDB, Seperator, "where `UserID`=" & CStr(Me.ID) & sWhere & sLimit)
+            Return modTicket.getTicketsA(m_objDB, Seperator, "where `UserID`=" & CStr(Me.ID) & sWhere & sLimit)
         End Get
     End Property
     Public ReadOnly Property TicketsDS(Optional ByVal TicketID As Integer = 0) As DataSet
