@@ -68,6 +68,7 @@ Public Class clsPermissions
             ClientList = "Select clientid From clients"
             LocationList = "Select locationid From locations"
             ComputerList = "Select ComputerID From Computers"
+            AccessGroups = "Select GroupID From MasterGroups"
         End If
     End Sub
     ''' <summary>
@@ -354,6 +355,7 @@ Public Class clsPermissions
                         ' needed because IN () is invalid SQL.
                         If AccessGroups <> "" Then objdb.Execute("Delete From UserSec Where UserID=" & UserID & " AND ComputerID IN (Select ComputerID From SubGroupwChildren where GroupID in (" & AccessGroups & "));")
                     End If
+                    FillPerm(GroupPerm, objdb.GetRowsTable("Select GroupID, IFNULL(permission,0) From GroupPerm"))
                     objdb.Execute("DROP TABLE GroupPerm;")
                     objdb.Execute("DROP TABLE GroupPerm2;")
                     objdb.Execute("DROP TABLE ClientPerm;")
@@ -368,6 +370,9 @@ Public Class clsPermissions
                     AccessGroups = AccessGroups.Replace(",,", ",").Replace(",,", ",").Replace(",,", ",").Replace(",,", ",").Replace(",,", ",").Replace(",,", ",").Replace(",,", ",")
                     Exit For
                 Next
+                ' The rights written into UserSec above are what ClientAccess and ComputerAccess read.
+                FillPerm(ClientPerm, objdb.GetRowsTable("Select ClientID, IFNULL(Permission,0) From UserSec Where ComputerID=0 and UserID=" & UserID))
+                FillPerm(ComputerPerm, objdb.GetRowsTable("Select ComputerID, IFNULL(Permission,0) From UserSec Where ComputerID>0 and UserID=" & UserID))
             End If
         End If
         dsTmp = Nothing
@@ -390,6 +395,12 @@ Public Class clsPermissions
         Return String.Join(",", parts)
     End Function
 
+    Private Shared Sub FillPerm(ByVal perm As Hashtable, ByVal rows As Hashtable)
+        For Each key As String In rows.Keys
+            perm(CInt(key)) = CLng(rows(key))
+        Next
+    End Sub
+
     Public Property GetAccessGroups As String
         Get
             ' Children is joined with no separator, so it must end with a comma to keep the IDs
@@ -397,7 +408,7 @@ Public Class clsPermissions
             Return Children & Groups.TrimEnd(",")
         End Get
         Set(ByVal str As String)
-            strClients = str
+            AccessGroups = str
         End Set
     End Property
     ''' <summary>

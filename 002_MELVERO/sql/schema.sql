@@ -1,0 +1,868 @@
+-- Database schema for the library: every table, view and procedure that its SQL names.
+-- Load with the mariadb client into an empty database on a server with lower_case_table_names=1.
+
+CREATE TABLE clients (
+  ClientID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  FirstName VARCHAR(255) NOT NULL DEFAULT '',
+  LastName VARCHAR(255) NOT NULL DEFAULT '',
+  Company VARCHAR(255) NOT NULL DEFAULT '',
+  Address1 VARCHAR(255) NOT NULL DEFAULT '',
+  Address2 VARCHAR(255) NOT NULL DEFAULT '',
+  City VARCHAR(255) NOT NULL DEFAULT '',
+  State VARCHAR(255) NOT NULL DEFAULT '',
+  Zip VARCHAR(255) NOT NULL DEFAULT '',
+  Country VARCHAR(255) NOT NULL DEFAULT '',
+  Phone VARCHAR(255) NOT NULL DEFAULT '',
+  Fax VARCHAR(255) NOT NULL DEFAULT '',
+  Comment TEXT NOT NULL DEFAULT '',
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Last_User VARCHAR(255) NOT NULL DEFAULT '',
+  SupportMins INT NOT NULL DEFAULT 0,
+  ExternalID INT NOT NULL DEFAULT 0,
+  Flags INT NOT NULL DEFAULT 0,
+  GUID VARCHAR(255) NOT NULL DEFAULT '',
+  Permissions INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE locations (
+  LocationID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  Address VARCHAR(255) NOT NULL DEFAULT '',
+  City VARCHAR(255) NOT NULL DEFAULT '',
+  State VARCHAR(255) NOT NULL DEFAULT '',
+  Zip VARCHAR(255) NOT NULL DEFAULT '',
+  Country VARCHAR(255) NOT NULL DEFAULT '',
+  Phone VARCHAR(255) NOT NULL DEFAULT '',
+  Fax VARCHAR(255) NOT NULL DEFAULT '',
+  ContactID INT NOT NULL DEFAULT 0,
+  Comments TEXT NOT NULL DEFAULT '',
+  Schedule INT NOT NULL DEFAULT 0,
+  Router VARCHAR(255) NOT NULL DEFAULT '',
+  RouterPort INT NOT NULL DEFAULT 0,
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Last_User VARCHAR(255) NOT NULL DEFAULT '',
+  Data1 INT NOT NULL DEFAULT 0,
+  Data2 INT NOT NULL DEFAULT 0,
+  PasswordID INT NOT NULL DEFAULT 0,
+  GroupID INT NOT NULL DEFAULT 0,
+  ProbeID INT NOT NULL DEFAULT 0,
+  AlertMessage TEXT NOT NULL DEFAULT '',
+  AlertAction INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE contacts (
+  ContactID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  FirstName VARCHAR(255) NOT NULL DEFAULT '',
+  LastName VARCHAR(255) NOT NULL DEFAULT '',
+  Address1 VARCHAR(255) NOT NULL DEFAULT '',
+  Address2 VARCHAR(255) NOT NULL DEFAULT '',
+  City VARCHAR(255) NOT NULL DEFAULT '',
+  State VARCHAR(255) NOT NULL DEFAULT '',
+  Zip VARCHAR(255) NOT NULL DEFAULT '',
+  Phone VARCHAR(255) NOT NULL DEFAULT '',
+  Cell VARCHAR(255) NOT NULL DEFAULT '',
+  Fax VARCHAR(255) NOT NULL DEFAULT '',
+  Pager VARCHAR(255) NOT NULL DEFAULT '',
+  Email VARCHAR(255) NOT NULL DEFAULT '',
+  MSN VARCHAR(255) NOT NULL DEFAULT '',
+  AIM VARCHAR(255) NOT NULL DEFAULT '',
+  ICQ VARCHAR(255) NOT NULL DEFAULT '',
+  NetBiosName VARCHAR(255) NOT NULL DEFAULT '',
+  NetBoisName VARCHAR(255) NOT NULL DEFAULT '',
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Last_User VARCHAR(255) NOT NULL DEFAULT '',
+  ExternalID INT NOT NULL DEFAULT 0,
+  GUID VARCHAR(255) NOT NULL DEFAULT '',
+  Password VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE computers (
+  ComputerID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ContactID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  Domain VARCHAR(255) NOT NULL DEFAULT '',
+  Username VARCHAR(255) NOT NULL DEFAULT '',
+  PCDate VARCHAR(255) NOT NULL DEFAULT '',
+  TimeZone INT NOT NULL DEFAULT 0,
+  OS VARCHAR(255) NOT NULL DEFAULT '',
+  WinDir VARCHAR(255) NOT NULL DEFAULT '',
+  Version VARCHAR(255) NOT NULL DEFAULT '',
+  BiosName VARCHAR(255) NOT NULL DEFAULT '',
+  BiosVer VARCHAR(255) NOT NULL DEFAULT '',
+  BiosMFG VARCHAR(255) NOT NULL DEFAULT '',
+  BiosFlash VARCHAR(255) NOT NULL DEFAULT '',
+  USB TEXT NOT NULL DEFAULT '',
+  Tape TEXT NOT NULL DEFAULT '',
+  Sound TEXT NOT NULL DEFAULT '',
+  SCSI TEXT NOT NULL DEFAULT '',
+  Serial TEXT NOT NULL DEFAULT '',
+  Parallel TEXT NOT NULL DEFAULT '',
+  IRQ TEXT NOT NULL DEFAULT '',
+  DMA TEXT NOT NULL DEFAULT '',
+  Address TEXT NOT NULL DEFAULT '',
+  Ports TEXT NOT NULL DEFAULT '',
+  Comment TEXT NOT NULL DEFAULT '',
+  Permissions INT NOT NULL DEFAULT 0,
+  ServiceVersion VARCHAR(255) NOT NULL DEFAULT '',
+  LastContact DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Password VARCHAR(255) NOT NULL DEFAULT '',
+  Memory TEXT NOT NULL DEFAULT '',
+  Video TEXT NOT NULL DEFAULT '',
+  Processors TEXT NOT NULL DEFAULT '',
+  Nic TEXT NOT NULL DEFAULT '',
+  DNSInfo TEXT NOT NULL DEFAULT '',
+  LastInventory DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  CPUUsage INT NOT NULL DEFAULT 0,
+  TotalMemory INT NOT NULL DEFAULT 0,
+  MemoryAvail INT NOT NULL DEFAULT 0,
+  LocalAddress VARCHAR(255) NOT NULL DEFAULT '',
+  RouterAddress VARCHAR(255) NOT NULL DEFAULT '',
+  Flags INT NOT NULL DEFAULT 0,
+  Modems TEXT NOT NULL DEFAULT '',
+  DistributedApps TEXT NOT NULL DEFAULT '',
+  Shares TEXT NOT NULL DEFAULT '',
+  BrowseList TEXT NOT NULL DEFAULT '',
+  VirusScanner VARCHAR(255) NOT NULL DEFAULT '',
+  VirusDefs VARCHAR(255) NOT NULL DEFAULT '',
+  VirusAP INT NOT NULL DEFAULT 0,
+  WindowsUpdate VARCHAR(255) NOT NULL DEFAULT '',
+  AssetTag VARCHAR(255) NOT NULL DEFAULT '',
+  UserAccounts TEXT NOT NULL DEFAULT '',
+  Licenses TEXT NOT NULL DEFAULT '',
+  LicensesInUse TEXT NOT NULL DEFAULT '',
+  UpTime INT NOT NULL DEFAULT 0,
+  DataIn BIGINT NOT NULL DEFAULT 0,
+  DataOut BIGINT NOT NULL DEFAULT 0,
+  UPS TEXT NOT NULL DEFAULT '',
+  Tweaks INT NOT NULL DEFAULT 0,
+  TempFiles INT NOT NULL DEFAULT 0,
+  AssetDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  MAC VARCHAR(255) NOT NULL DEFAULT '',
+  DateAdded DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Bandwidth INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE commands (
+  CmdID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ComputerID INT NOT NULL DEFAULT 0,
+  Command INT NOT NULL DEFAULT 0,
+  Parameters TEXT NOT NULL DEFAULT '',
+  FastTalk INT NOT NULL DEFAULT 0,
+  Status INT NOT NULL DEFAULT 0,
+  Output MEDIUMTEXT NOT NULL DEFAULT ''
+);
+
+CREATE TABLE tickets (
+  TicketID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  ProjectID INT NOT NULL DEFAULT 0,
+  UserID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  Subject VARCHAR(255) NOT NULL DEFAULT '',
+  Status INT NOT NULL DEFAULT 1,
+  Priority INT NOT NULL DEFAULT 0,
+  Level INT NOT NULL DEFAULT 0,
+  Category INT NOT NULL DEFAULT 0,
+  Time INT NOT NULL DEFAULT 0,
+  DueDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  StartedDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  ContactDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  UpdateDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  RequestorEmail VARCHAR(255) NOT NULL DEFAULT '',
+  CCEmail TEXT NOT NULL DEFAULT '',
+  ExternalID INT NOT NULL DEFAULT 0,
+  MonitorID INT NOT NULL DEFAULT 0,
+  GroupID INT NOT NULL DEFAULT 0,
+  GUID VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE ticketdata (
+  TicketDataID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  TicketID INT NOT NULL DEFAULT 0,
+  DataType INT NOT NULL DEFAULT 0,
+  Data MEDIUMTEXT NOT NULL DEFAULT '',
+  Address VARCHAR(255) NOT NULL DEFAULT '',
+  UserID INT NOT NULL DEFAULT 0,
+  Attachment LONGBLOB NOT NULL DEFAULT '',
+  TicketDataDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE ticketstatus (
+  TicketStatusID INT NOT NULL PRIMARY KEY,
+  TicketStatus VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE ticketpriority (
+  Priority INT NOT NULL PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE ticketdatatypes (
+  TicketDataID INT NOT NULL PRIMARY KEY,
+  TicketDataType VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE projects (
+  ProjectID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  TicketID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  Description TEXT NOT NULL DEFAULT '',
+  Started DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Finished DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Leader INT NOT NULL DEFAULT 0,
+  DateDue DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Last_User VARCHAR(255) NOT NULL DEFAULT '',
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE timeslips (
+  TimeSlipID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  UserID INT NOT NULL DEFAULT 0,
+  ClientID INT NOT NULL DEFAULT 0,
+  ProjectID INT NOT NULL DEFAULT 0,
+  TicketID INT NOT NULL DEFAULT 0,
+  Hours INT NOT NULL DEFAULT 0,
+  Mins INT NOT NULL DEFAULT 0,
+  Done INT NOT NULL DEFAULT 0,
+  Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Description TEXT NOT NULL DEFAULT '',
+  Notes TEXT NOT NULL DEFAULT '',
+  Billed INT NOT NULL DEFAULT 0,
+  Category INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE timecategory (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  Extra1 VARCHAR(255) NOT NULL DEFAULT '',
+  Extra2 VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE timers (
+  TimerID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  UserID INT NOT NULL DEFAULT 0,
+  TicketID INT NOT NULL DEFAULT 0,
+  StartTime DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  TimerStart DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Minutes INT NOT NULL DEFAULT 0,
+  Running INT NOT NULL DEFAULT 0,
+  Notes TEXT NOT NULL DEFAULT ''
+);
+
+CREATE TABLE users (
+  UserID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  ClientID VARCHAR(255) NOT NULL DEFAULT '',
+  Email VARCHAR(255) NOT NULL DEFAULT '',
+  Permissions TEXT NOT NULL DEFAULT '',
+  Secondary TEXT NOT NULL DEFAULT '',
+  Flags INT NOT NULL DEFAULT 0,
+  TicketLevel INT NOT NULL DEFAULT 0,
+  OpenTickets INT NOT NULL DEFAULT 0,
+  NewTickets INT NOT NULL DEFAULT 0,
+  MapiProfile VARCHAR(255) NOT NULL DEFAULT '',
+  CommandLevel INT NOT NULL DEFAULT 0,
+  Manager INT NOT NULL DEFAULT 0,
+  LoginReport INT NOT NULL DEFAULT 0,
+  LogoutReport INT NOT NULL DEFAULT 0,
+  AuditLevel INT NOT NULL DEFAULT 0,
+  TicketRouter INT NOT NULL DEFAULT 0,
+  RegionID INT NOT NULL DEFAULT 0,
+  GroupSecurity INT NOT NULL DEFAULT 0,
+  FolderID INT NOT NULL DEFAULT 0,
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Last_User VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE users_extend (
+  UserID INT NOT NULL PRIMARY KEY,
+  Status INT NOT NULL DEFAULT 0,
+  ClientID INT NOT NULL DEFAULT 0,
+  StatusMSG VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE usersec (
+  UserID INT NOT NULL,
+  ClientID INT NOT NULL,
+  ComputerID INT NOT NULL,
+  Permission BIGINT NOT NULL DEFAULT 0,
+  PRIMARY KEY (UserID, ClientID, ComputerID)
+);
+
+CREATE TABLE userclasses (
+  ClassID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Permissions BIGINT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE permissions (
+  PermID INT NOT NULL,
+  ClassID INT NOT NULL,
+  Permission BIGINT NOT NULL DEFAULT 0,
+  PRIMARY KEY (PermID, ClassID)
+);
+
+CREATE TABLE regions (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE mastergroups (
+  GroupID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ParentID INT NOT NULL DEFAULT 0,
+  Parents TEXT NOT NULL DEFAULT '',
+  Children TEXT NOT NULL DEFAULT '',
+  Depth INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  FullName VARCHAR(255) NOT NULL DEFAULT '',
+  Permissions INT NOT NULL DEFAULT 0,
+  Template INT NOT NULL DEFAULT 0,
+  AutoJoinScript INT NOT NULL DEFAULT 0,
+  Master INT NOT NULL DEFAULT 0,
+  LimitToParent INT NOT NULL DEFAULT 0,
+  Control INT NOT NULL DEFAULT 0,
+  ControlID INT NOT NULL DEFAULT 0,
+  Notes TEXT NOT NULL DEFAULT '',
+  GroupType INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE subgroups (
+  GroupID INT NOT NULL,
+  ComputerID INT NOT NULL,
+  PRIMARY KEY (GroupID, ComputerID)
+);
+
+CREATE TABLE subgroupwchildren (
+  GroupID INT NOT NULL,
+  ComputerID INT NOT NULL,
+  PRIMARY KEY (GroupID, ComputerID)
+);
+
+CREATE TABLE properties (
+  Name VARCHAR(255) NOT NULL PRIMARY KEY,
+  Value TEXT NOT NULL DEFAULT ''
+);
+
+CREATE TABLE config (
+  MajorVersion INT NOT NULL DEFAULT 0,
+  MinorVersion INT NOT NULL DEFAULT 0,
+  ClientVersion INT NOT NULL DEFAULT 0,
+  DownloadURL VARCHAR(255) NOT NULL DEFAULT '',
+  UpdateName VARCHAR(255) NOT NULL DEFAULT '',
+  RedirHostName VARCHAR(255) NOT NULL DEFAULT '',
+  RedirPort INT NOT NULL DEFAULT 0,
+  RedirPasscode INT NOT NULL DEFAULT 0,
+  SystemPassword VARCHAR(255) NOT NULL DEFAULT '',
+  OldSystemPassword VARCHAR(255) NOT NULL DEFAULT '',
+  LTShare VARCHAR(255) NOT NULL DEFAULT '',
+  LocalLTShare VARCHAR(255) NOT NULL DEFAULT '',
+  License TEXT NOT NULL DEFAULT '',
+  VerifierData TEXT NOT NULL DEFAULT '',
+  LastUpdate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  AgentIP VARCHAR(255) NOT NULL DEFAULT '',
+  DynamicClients INT NOT NULL DEFAULT 0,
+  MailServer VARCHAR(255) NOT NULL DEFAULT '',
+  MailUser VARCHAR(255) NOT NULL DEFAULT '',
+  MailPass VARCHAR(255) NOT NULL DEFAULT '',
+  SubjectFilter VARCHAR(255) NOT NULL DEFAULT '',
+  SupportEmail VARCHAR(255) NOT NULL DEFAULT '',
+  SiteName VARCHAR(255) NOT NULL DEFAULT '',
+  SupportMessage TEXT NOT NULL DEFAULT '',
+  FinishMessage TEXT NOT NULL DEFAULT '',
+  MessageFooter TEXT NOT NULL DEFAULT ''
+);
+
+INSERT INTO config () VALUES ();
+
+CREATE TABLE plugincalls (
+  PluginType INT NOT NULL DEFAULT 0,
+  ID INT NOT NULL DEFAULT 0,
+  Param1 INT NOT NULL DEFAULT 0,
+  Param2 TEXT NOT NULL DEFAULT '',
+  Param3 TEXT NOT NULL DEFAULT '',
+  Param4 INT NOT NULL DEFAULT 0,
+  LastDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE scriptstate (
+  ScriptID INT NOT NULL,
+  ComputerID INT NOT NULL,
+  Variable VARCHAR(255) NOT NULL,
+  Value TEXT NOT NULL DEFAULT '',
+  PRIMARY KEY (ScriptID, ComputerID, Variable)
+);
+
+CREATE TABLE scriptstats (
+  ComputerID INT NOT NULL,
+  Name VARCHAR(255) NOT NULL,
+  Count INT NOT NULL DEFAULT 0,
+  PRIMARY KEY (ComputerID, Name)
+);
+
+CREATE TABLE extrafield (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Form INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE extrafielddata (
+  ID INT NOT NULL,
+  ExtraFieldID INT NOT NULL,
+  Value TEXT NOT NULL DEFAULT '',
+  PRIMARY KEY (ID, ExtraFieldID)
+);
+
+CREATE TABLE outgoingemails (
+  `From` VARCHAR(255) NOT NULL DEFAULT '',
+  `To` TEXT NOT NULL DEFAULT '',
+  CC TEXT NOT NULL DEFAULT '',
+  Subject VARCHAR(255) NOT NULL DEFAULT '',
+  Body MEDIUMTEXT NOT NULL DEFAULT '',
+  AttachName VARCHAR(255) NOT NULL DEFAULT '',
+  Attachment LONGBLOB NOT NULL DEFAULT ''
+);
+
+CREATE TABLE passwords (
+  PasswordID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  Title VARCHAR(255) NOT NULL DEFAULT '',
+  UserName VARCHAR(255) NOT NULL DEFAULT '',
+  URL VARCHAR(255) NOT NULL DEFAULT '',
+  Password BLOB NOT NULL DEFAULT '',
+  Notes TEXT NOT NULL DEFAULT '',
+  ExpireDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  Last_User VARCHAR(255) NOT NULL DEFAULT '',
+  Last_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE productkeys (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  ProductName VARCHAR(255) NOT NULL DEFAULT '',
+  Serial VARCHAR(255) NOT NULL DEFAULT '',
+  License VARCHAR(255) NOT NULL DEFAULT '',
+  ExpireDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  UseExpire INT NOT NULL DEFAULT 0,
+  Notes TEXT NOT NULL DEFAULT ''
+);
+
+CREATE TABLE alerts (
+  AlertID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ComputerID INT NOT NULL DEFAULT 0,
+  AlertDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE agents (
+  AgentID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  ContactID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE documents (
+  DocumentID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE networkdevices (
+  DeviceID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  LocationID INT NOT NULL DEFAULT 0,
+  ContactID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  DeviceType INT NOT NULL DEFAULT 0,
+  IPAddress VARCHAR(255) NOT NULL DEFAULT '',
+  MAC VARCHAR(255) NOT NULL DEFAULT '',
+  OS VARCHAR(255) NOT NULL DEFAULT '',
+  SNMP INT NOT NULL DEFAULT 0,
+  SNMPComm VARCHAR(255) NOT NULL DEFAULT '',
+  AssetDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE routers (
+  RouterID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  MFG VARCHAR(255) NOT NULL DEFAULT '',
+  Model VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE links (
+  LinkID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  URL VARCHAR(255) NOT NULL DEFAULT '',
+  Category VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE reports (
+  ReportID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE lt_scripts (
+  ScriptID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  FolderID INT NOT NULL DEFAULT 0,
+  ScriptName VARCHAR(255) NOT NULL DEFAULT '',
+  ScriptNotes TEXT NOT NULL DEFAULT '',
+  ScriptGuid VARCHAR(255) NOT NULL DEFAULT '',
+  ScriptData MEDIUMTEXT NOT NULL DEFAULT '',
+  ComputerScript INT NOT NULL DEFAULT 0,
+  EditPermission VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE scheduledscripts (
+  ComputerID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  ClientID INT NOT NULL DEFAULT 0,
+  GroupID INT NOT NULL DEFAULT 0,
+  ScriptID INT NOT NULL DEFAULT 0,
+  NextRun DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  `Interval` INT NOT NULL DEFAULT 0,
+  `Repeat` INT NOT NULL DEFAULT 0,
+  Parameters TEXT NOT NULL DEFAULT '',
+  Priority INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE scheduledcommands (
+  ScheduleID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  LocationID INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE applicationwhitelist (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE applicationblacklist (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE mobiledevices (
+  MobileID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  DeviceName VARCHAR(255) NOT NULL DEFAULT '',
+  OsType INT NOT NULL DEFAULT 0,
+  PropertyStatus INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE mobiledeviceinfo (
+  MobileID INT NOT NULL PRIMARY KEY,
+  DeviceName VARCHAR(255) NOT NULL DEFAULT '',
+  LastContact DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  AssetDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  DateAdded DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  TotalMemory BIGINT NOT NULL DEFAULT 0,
+  MemoryAvail BIGINT NOT NULL DEFAULT 0,
+  MAC VARCHAR(255) NOT NULL DEFAULT '',
+  OSVersion VARCHAR(255) NOT NULL DEFAULT '',
+  BuildVersion VARCHAR(255) NOT NULL DEFAULT '',
+  ModelName VARCHAR(255) NOT NULL DEFAULT '',
+  Model VARCHAR(255) NOT NULL DEFAULT '',
+  ProductName VARCHAR(255) NOT NULL DEFAULT '',
+  SerialNumber VARCHAR(255) NOT NULL DEFAULT '',
+  IMEI VARCHAR(255) NOT NULL DEFAULT '',
+  MEID VARCHAR(255) NOT NULL DEFAULT '',
+  ModemFirmwareVersion VARCHAR(255) NOT NULL DEFAULT '',
+  ICCID VARCHAR(255) NOT NULL DEFAULT '',
+  BluetoothMAC VARCHAR(255) NOT NULL DEFAULT '',
+  SIMOperatorName VARCHAR(255) NOT NULL DEFAULT '',
+  SubscriberOperatorName VARCHAR(255) NOT NULL DEFAULT '',
+  CarrierSettingsVersion VARCHAR(255) NOT NULL DEFAULT '',
+  PhoneNumber VARCHAR(255) NOT NULL DEFAULT '',
+  DataInWifi BIGINT NOT NULL DEFAULT 0,
+  DataOutWifi BIGINT NOT NULL DEFAULT 0,
+  DataInCell BIGINT NOT NULL DEFAULT 0,
+  DataOutCell BIGINT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE mobilelocation (
+  MobileID INT NOT NULL PRIMARY KEY,
+  Latitude DOUBLE NOT NULL DEFAULT 0,
+  Longitude DOUBLE NOT NULL DEFAULT 0,
+  Altitude DOUBLE NOT NULL DEFAULT 0,
+  HorAcc DOUBLE NOT NULL DEFAULT 0,
+  VerAcc DOUBLE NOT NULL DEFAULT 0,
+  Speed DOUBLE NOT NULL DEFAULT 0,
+  Course DOUBLE NOT NULL DEFAULT 0,
+  LastUpdate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE mobilecommands (
+  CmdID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  MobileID INT NOT NULL DEFAULT 0,
+  Command INT NOT NULL DEFAULT 0,
+  Parameters TEXT NOT NULL DEFAULT '',
+  Status INT NOT NULL DEFAULT 0,
+  Output MEDIUMTEXT NOT NULL DEFAULT '',
+  TargetFlags INT NOT NULL DEFAULT 0,
+  UserID INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE mobileconfigclass (
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  Description TEXT NOT NULL DEFAULT '',
+  ClientID INT NOT NULL DEFAULT 0,
+  LocationID INT NOT NULL DEFAULT 0,
+  LastUpdate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE mobileiosinstalledprofiles (
+  MobileID INT NOT NULL DEFAULT 0,
+  ProfileID VARCHAR(255) NOT NULL DEFAULT '',
+  Name VARCHAR(255) NOT NULL DEFAULT '',
+  Description TEXT NOT NULL DEFAULT ''
+);
+
+CREATE TABLE mobileiosinstalledapps (
+  MobileID INT NOT NULL,
+  AppID INT NOT NULL,
+  AppVersion VARCHAR(255) NOT NULL DEFAULT '',
+  PRIMARY KEY (MobileID, AppID)
+);
+
+CREATE TABLE mobileiosapplookup (
+  AppID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  AppName VARCHAR(255) NOT NULL DEFAULT '',
+  AppVersion VARCHAR(255) NOT NULL DEFAULT '',
+  BundleID VARCHAR(255) NOT NULL DEFAULT '',
+  ShortVersion VARCHAR(255) NOT NULL DEFAULT '',
+  AppSize BIGINT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE mobileandroidinstalledapps (
+  MobileID INT NOT NULL,
+  AppID INT NOT NULL,
+  AppVersion VARCHAR(255) NOT NULL DEFAULT '',
+  PRIMARY KEY (MobileID, AppID)
+);
+
+CREATE TABLE mobileandroidapplookup (
+  AppID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  AppName VARCHAR(255) NOT NULL DEFAULT '',
+  AppVersion VARCHAR(255) NOT NULL DEFAULT '',
+  ProcessName VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE h_mobilegeolocation (
+  MobileID INT NOT NULL DEFAULT 0,
+  Longitude DOUBLE NOT NULL DEFAULT 0,
+  Latitude DOUBLE NOT NULL DEFAULT 0,
+  HorizontalAccuracy DOUBLE NOT NULL DEFAULT 0,
+  LastLocationReportTime DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+  TimeEntered DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE h_mobiledata (
+  MobileID INT NOT NULL DEFAULT 0,
+  NetworkDataIn BIGINT NOT NULL DEFAULT 0,
+  NetworkDataOut BIGINT NOT NULL DEFAULT 0,
+  WifiDataIn BIGINT NOT NULL DEFAULT 0,
+  WifiDataOut BIGINT NOT NULL DEFAULT 0,
+  TimeEntered DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE h_users (
+  UserID INT NOT NULL DEFAULT 0,
+  Message TEXT NOT NULL DEFAULT '',
+  ID INT NOT NULL DEFAULT 0,
+  AuditAction INT NOT NULL DEFAULT 0,
+  `Undo` TEXT NOT NULL DEFAULT ''
+);
+
+CREATE TABLE orderparts (
+  OrderPartID INT NOT NULL PRIMARY KEY,
+  Status INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE quotes (
+  QuoteID INT NOT NULL PRIMARY KEY,
+  Status INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE infocategory (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  CategoryName VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE redirectionapps (
+  Name VARCHAR(255) NOT NULL PRIMARY KEY,
+  Port INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE customcommands (
+  ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE schedules (
+  ScheduleID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE scripts (
+  ScriptID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE sensorchecks (
+  SensID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE templates (
+  TemplateID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE availableapps (
+  AppID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  Name VARCHAR(255) NOT NULL DEFAULT ''
+);
+
+CREATE VIEW v_extradataclients AS
+  SELECT c.ClientID, f.ID AS ExtraFieldID, f.Name, d.Value
+  FROM clients c
+  JOIN extrafielddata d ON d.ID = c.ClientID
+  JOIN extrafield f ON f.ID = d.ExtraFieldID AND f.Form = 1;
+
+CREATE VIEW v_extradatalocations AS
+  SELECT l.LocationID, l.ClientID, f.ID AS ExtraFieldID, f.Name, d.Value
+  FROM locations l
+  JOIN extrafielddata d ON d.ID = l.LocationID
+  JOIN extrafield f ON f.ID = d.ExtraFieldID AND f.Form = 2;
+
+DELIMITER //
+
+CREATE PROCEDURE sp_ClientSimpleSearch(IN p_text VARCHAR(255), IN p_page INT, IN p_pagesize INT, IN p_userid INT)
+BEGIN
+  DECLARE v_count INT DEFAULT IF(p_pagesize > 0, p_pagesize, 2147483647);
+  DECLARE v_start INT DEFAULT IF(p_pagesize > 0 AND p_page > 1, (p_page - 1) * p_pagesize, 0);
+  SELECT c.ClientID, c.Name, c.Company, c.FirstName, c.LastName, c.City, c.State, c.Phone
+  FROM clients c
+  WHERE (c.Name LIKE CONCAT('%', p_text, '%') OR c.Company LIKE CONCAT('%', p_text, '%')
+         OR c.FirstName LIKE CONCAT('%', p_text, '%') OR c.LastName LIKE CONCAT('%', p_text, '%'))
+    AND (p_userid < 0 OR c.ClientID IN (SELECT ClientID FROM usersec WHERE UserID = p_userid))
+  ORDER BY c.Name
+  LIMIT v_start, v_count;
+END //
+
+CREATE PROCEDURE sp_ComputerSimpleSearch(IN p_text VARCHAR(255), IN p_page INT, IN p_pagesize INT, IN p_userid INT)
+BEGIN
+  DECLARE v_count INT DEFAULT IF(p_pagesize > 0, p_pagesize, 2147483647);
+  DECLARE v_start INT DEFAULT IF(p_pagesize > 0 AND p_page > 1, (p_page - 1) * p_pagesize, 0);
+  SELECT c.ComputerID, c.Name, c.ClientID, c.LocationID, c.Domain, c.Username, c.OS, c.LocalAddress, c.MAC, c.LastContact
+  FROM computers c
+  WHERE (c.Name LIKE CONCAT('%', p_text, '%') OR c.Domain LIKE CONCAT('%', p_text, '%')
+         OR c.Username LIKE CONCAT('%', p_text, '%') OR c.LocalAddress LIKE CONCAT('%', p_text, '%')
+         OR c.MAC LIKE CONCAT('%', p_text, '%'))
+    AND (p_userid < 0 OR c.ComputerID IN (SELECT ComputerID FROM usersec WHERE UserID = p_userid))
+  ORDER BY c.Name
+  LIMIT v_start, v_count;
+END //
+
+CREATE PROCEDURE sp_ContactSimpleSearch(IN p_text VARCHAR(255), IN p_page INT, IN p_pagesize INT, IN p_userid INT)
+BEGIN
+  DECLARE v_count INT DEFAULT IF(p_pagesize > 0, p_pagesize, 2147483647);
+  DECLARE v_start INT DEFAULT IF(p_pagesize > 0 AND p_page > 1, (p_page - 1) * p_pagesize, 0);
+  SELECT c.ContactID, c.ClientID, c.LocationID, c.FirstName, c.LastName, c.Email, c.Phone, c.Cell
+  FROM contacts c
+  WHERE (c.FirstName LIKE CONCAT('%', p_text, '%') OR c.LastName LIKE CONCAT('%', p_text, '%')
+         OR c.Email LIKE CONCAT('%', p_text, '%') OR c.Phone LIKE CONCAT('%', p_text, '%'))
+    AND (p_userid < 0 OR c.ClientID IN (SELECT ClientID FROM usersec WHERE UserID = p_userid))
+  ORDER BY c.LastName, c.FirstName
+  LIMIT v_start, v_count;
+END //
+
+CREATE PROCEDURE sp_LocationSimpleSearch(IN p_text VARCHAR(255), IN p_page INT, IN p_pagesize INT, IN p_userid INT)
+BEGIN
+  DECLARE v_count INT DEFAULT IF(p_pagesize > 0, p_pagesize, 2147483647);
+  DECLARE v_start INT DEFAULT IF(p_pagesize > 0 AND p_page > 1, (p_page - 1) * p_pagesize, 0);
+  SELECT l.LocationID, l.ClientID, l.Name, l.Address, l.City, l.State, l.Phone
+  FROM locations l
+  WHERE (l.Name LIKE CONCAT('%', p_text, '%') OR l.Address LIKE CONCAT('%', p_text, '%')
+         OR l.City LIKE CONCAT('%', p_text, '%'))
+    AND (p_userid < 0 OR l.ClientID IN (SELECT ClientID FROM usersec WHERE UserID = p_userid))
+  ORDER BY l.Name
+  LIMIT v_start, v_count;
+END //
+
+CREATE PROCEDURE sp_NetworkDeviceSimpleSearch(IN p_text VARCHAR(255), IN p_page INT, IN p_pagesize INT, IN p_userid INT)
+BEGIN
+  DECLARE v_count INT DEFAULT IF(p_pagesize > 0, p_pagesize, 2147483647);
+  DECLARE v_start INT DEFAULT IF(p_pagesize > 0 AND p_page > 1, (p_page - 1) * p_pagesize, 0);
+  SELECT n.DeviceID, n.LocationID, n.Name, n.IPAddress, n.MAC, n.OS, n.DeviceType
+  FROM networkdevices n
+  WHERE (n.Name LIKE CONCAT('%', p_text, '%') OR n.IPAddress LIKE CONCAT('%', p_text, '%')
+         OR n.MAC LIKE CONCAT('%', p_text, '%'))
+    AND (p_userid < 0 OR n.LocationID IN (SELECT LocationID FROM locations WHERE ClientID IN (SELECT ClientID FROM usersec WHERE UserID = p_userid)))
+  ORDER BY n.Name
+  LIMIT v_start, v_count;
+END //
+
+CREATE PROCEDURE sp_PasswordSimpleSearch(IN p_text VARCHAR(255), IN p_page INT, IN p_pagesize INT, IN p_userid INT)
+BEGIN
+  DECLARE v_count INT DEFAULT IF(p_pagesize > 0, p_pagesize, 2147483647);
+  DECLARE v_start INT DEFAULT IF(p_pagesize > 0 AND p_page > 1, (p_page - 1) * p_pagesize, 0);
+  SELECT p.PasswordID, p.ClientID, p.LocationID, p.Title, p.UserName, p.URL, p.Notes, p.ExpireDate
+  FROM passwords p
+  WHERE (p.Title LIKE CONCAT('%', p_text, '%') OR p.UserName LIKE CONCAT('%', p_text, '%')
+         OR p.URL LIKE CONCAT('%', p_text, '%') OR p.Notes LIKE CONCAT('%', p_text, '%'))
+    AND (p_userid < 0 OR p.ClientID IN (SELECT ClientID FROM usersec WHERE UserID = p_userid))
+  ORDER BY p.Title
+  LIMIT v_start, v_count;
+END //
+
+CREATE PROCEDURE sp_ProductkeySimpleSearch(IN p_text VARCHAR(255), IN p_page INT, IN p_pagesize INT, IN p_userid INT)
+BEGIN
+  DECLARE v_count INT DEFAULT IF(p_pagesize > 0, p_pagesize, 2147483647);
+  DECLARE v_start INT DEFAULT IF(p_pagesize > 0 AND p_page > 1, (p_page - 1) * p_pagesize, 0);
+  SELECT k.ID, k.ClientID, k.ProductName, k.Serial, k.License, k.Notes, k.ExpireDate
+  FROM productkeys k
+  WHERE (k.ProductName LIKE CONCAT('%', p_text, '%') OR k.Serial LIKE CONCAT('%', p_text, '%')
+         OR k.License LIKE CONCAT('%', p_text, '%') OR k.Notes LIKE CONCAT('%', p_text, '%'))
+    AND (p_userid < 0 OR k.ClientID IN (SELECT ClientID FROM usersec WHERE UserID = p_userid))
+  ORDER BY k.ProductName
+  LIMIT v_start, v_count;
+END //
+
+CREATE PROCEDURE sp_TicketSimpleSearch(IN p_text VARCHAR(255), IN p_page INT, IN p_pagesize INT, IN p_userid INT)
+BEGIN
+  DECLARE v_count INT DEFAULT IF(p_pagesize > 0, p_pagesize, 2147483647);
+  DECLARE v_start INT DEFAULT IF(p_pagesize > 0 AND p_page > 1, (p_page - 1) * p_pagesize, 0);
+  SELECT t.TicketID, t.ClientID, t.ComputerID, t.UserID, t.Subject, t.RequestorEmail, t.Status, t.Priority, t.StartedDate, t.UpdateDate
+  FROM tickets t
+  WHERE (t.Subject LIKE CONCAT('%', p_text, '%') OR t.RequestorEmail LIKE CONCAT('%', p_text, '%'))
+    AND (p_userid < 0 OR t.ClientID IN (SELECT ClientID FROM usersec WHERE UserID = p_userid))
+  ORDER BY t.TicketID DESC
+  LIMIT v_start, v_count;
+END //
+
+CREATE PROCEDURE sp_GetMobileGroupPolicy(IN p_userid INT, IN p_mobileid INT)
+BEGIN
+  DECLARE v_policy BIGINT DEFAULT 0;
+  IF p_userid < 0 THEN
+    SET v_policy = -1;
+  ELSE
+    SELECT IFNULL(BIT_OR(s.Permission), 0) & 4294967295 INTO v_policy
+    FROM usersec s JOIN mobiledevices m ON m.ClientID = s.ClientID
+    WHERE s.UserID = p_userid AND m.MobileID = p_mobileid;
+    IF v_policy > 2147483647 THEN
+      SET v_policy = v_policy - 4294967296;
+    END IF;
+  END IF;
+  SELECT CAST(v_policy AS SIGNED) AS Policy;
+END //
+
+DELIMITER ;
