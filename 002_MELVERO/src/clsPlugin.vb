@@ -30,13 +30,15 @@ Public Class clsPlugin
 	''' <summary>
 	''' objdbtmr must be assigned before LoadPlugins, because loading reads AuthorizedPlugins
 	''' through it. Plugins come out of the constructor created but not initialized, and Initialize
-	''' must be called separately.
+	''' must be called separately. The new instance becomes modTicket.objPlugin, the one that
+	''' DoPluginMisses, the imports, clsAgenthost and the ticket notice reach.
 	''' </summary>
 	Public Sub New(ByVal DB As clsDB)
 		objdbtmr = DB
         PluginHost = New clsAgenthost()
 
 		LoadPlugins()
+		objPlugin = Me
 	End Sub
 #End Region
 
@@ -92,7 +94,7 @@ Public Class clsPlugin
                 p.Decommision()
             Next
 
-            For Each p As EvvaLin.Interfaces.IContact In TicketPlugin
+            For Each p As EvvaLin.Interfaces.ITicket In TicketPlugin
                 p.Decommision()
             Next
 
@@ -835,7 +837,7 @@ Public Class clsPlugin
 
     Friend Function GetUserInfo(ByVal ID As Integer) As EvvaLin.Interfaces.UserInfo
         Dim ui As New EvvaLin.Interfaces.UserInfo
-        Dim sql As DataSet = objdbtmr.ExecuteDataTable("select * from Userd Where UserID=" + CStr(ID))
+        Dim sql As DataSet = objdbtmr.ExecuteDataTable("select * from users Where UserID=" + CStr(ID))
         If Not sql Is Nothing AndAlso sql.Tables(0).Rows.Count > 0 Then
             For Each dr As DataRow In sql.Tables(0).Rows
                 ui.ID = ID
@@ -848,8 +850,8 @@ Public Class clsPlugin
                 If dr.IsNull("TicketRouter") = False Then
                     ui.TicketRouter = CBool(dr("TicketRouter"))
                 End If
-                If dr.IsNull("Supervisor") = False Then
-                    ui.Supervisor = CBool(dr("Supervisor"))
+                If dr.IsNull("Manager") = False Then
+                    ui.Supervisor = CBool(dr("Manager"))
                 End If
             Next
 
