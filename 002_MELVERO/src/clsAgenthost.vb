@@ -125,7 +125,7 @@ Friend Class clsAgenthost
     Public Sub WriteStat(ByRef Stat As EvvaLin.Interfaces.EvvaLinStat) Implements EvvaLin.Interfaces.IControlCenter.WriteStat
         If Stat.ComputerID < 1 Or Stat.Name = "" Then Exit Sub
         Try
-            objPlugin.objdbtmr.Execute("Insert Into ScriptStats (ComputerID,Name,Count) Values(" & Stat.ComputerID & "," & CheckString(Stat.Name, ",") & "," & Stat.Count & ") On Duplicate Key update Count=VALUES(Count)")
+            objPlugin.objdbtmr.Execute("Insert Into ScriptStats (ComputerID,Name,Count) Values(" & Stat.ComputerID & "," & CheckString(Stat.Name, ",") & Stat.Count & ") On Duplicate Key update Count=VALUES(Count)")
         Catch ex As Exception
 
         End Try
