@@ -5,7 +5,7 @@ Imports EvvaLin.Interfaces
 ''' <summary>
 ''' Plugins (clsPlugin) loaded from the run's own %Programfiles%\Evvalin\Plugins\, where the sample
 ''' plugin stand-in is copied; the host services they reach (clsAgenthost); logins from the host
-''' program stand-in. Each test puts back modTicket.objPlugin and Programfiles as it found them.
+''' program stand-in. Each test puts back modTicket.objPlugin and Programfiles as it found them and removes the folder.
 ''' </summary>
 Public Class PluginTests
     Implements IDisposable
@@ -17,6 +17,7 @@ Public Class PluginTests
     Public Sub Dispose() Implements IDisposable.Dispose
         modTicket.objPlugin = savedPlugin
         Environment.SetEnvironmentVariable("Programfiles", savedProgramFiles)
+        If Directory.Exists(ProgramFiles) Then Directory.Delete(ProgramFiles, True)
     End Sub
 
     ''' <summary>Copies the sample plugin to the plugin folder, lists its hash or not, and loads plugins.</summary>
