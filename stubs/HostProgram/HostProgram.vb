@@ -46,7 +46,7 @@ Module modMain
 
     Private Sub Report(ByVal how As String, ByVal api As clsAPI)
         Dim tickets As DataRow = api.SQL.ExecuteDataRow("SELECT COUNT(*) FROM tickets")
-        Console.WriteLine("Login(" & how & ") succeeded as " & api.User.Name & ": " & api.Client.getClientsA("' #'").Count & " clients, " & tickets(0).ToString & " tickets")
+        Console.WriteLine("Login(" & how & ") succeeded as " & api.User.Name & ": " & api.Client.getClientsA("' #'").Count & " clients this user may see, " & tickets(0).ToString & " tickets")
         For Each client As String In api.Client.getClientsA("' #'")
             Console.WriteLine("  client " & client)
         Next
