@@ -17,7 +17,7 @@ Public Class clsAudit
         Try
             ' Message and undo text go through CheckString before being placed inside quotes. The
             ' integer arguments are formatted directly.
-            Dim sSQL As String = String.Format("INSERT INTO h_users(UserID,Message,ID,AuditAction,`Undo`) VALUES({0},'{1}',{2},{3},'{4}')", userId, modDBHelper.CheckString(argMessage, " "), Id, argAction, modDBHelper.CheckString(argUndo, " "))
+            Dim sSQL As String = String.Format("INSERT INTO h_users(UserID,Message,ID,AuditAction,`Undo`) VALUES({0},'{1}',{2},{3},'{4}')", userId, modDBHelper.CheckString(argMessage), Id, argAction, modDBHelper.CheckString(argUndo))
             m_objDB.Execute(sSQL)
         Catch ex As System.Exception
             Throw ex
