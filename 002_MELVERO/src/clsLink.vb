@@ -45,7 +45,7 @@ Public Class clsLink
     End Function
 
     Function Save(ByVal Link As clsLinkInfo) As Integer
-        Call Save(Link.LinkID, Link.Name, Link.URL, Link.Category)
+        Return Save(Link.LinkID, Link.Name, Link.URL, Link.Category)
     End Function
 
     Function Save(ByVal LinkID As Integer, ByVal Name As String, ByVal URL As String, ByVal Category As String) As Integer
