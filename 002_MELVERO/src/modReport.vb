@@ -28,7 +28,7 @@ Module modReport
 			Dim ScriptID As String = db.GetValue("Select scriptid from lt_scripts where ScriptName = 'Run Report From Phone'", "-9999")
 			If CType(ScriptID, Integer) < 1 Then
 				Dim packScript As New clsPackedScript
-				Dim ScriptGUID As String = db.GetValue("SELECT UUID()", "-9999")
+				Dim ScriptGUID As String = db.GetValue("SELECT CONVERT(UUID() USING utf8)", "-9999")
 				packScript.InitializeScriptDataSet()
                 packScript.ScriptName = "Run Report From Phone"
                 packScript.ScriptNotes = "This is a script meant for the phone application. A quick easy way to send a report to a select email address. Parameters will be reportname, emailTo."
