@@ -65,11 +65,17 @@ Module modLink
 
     Friend Sub SurfTo(ByVal LinkID As Integer, ByVal db As clsDB)
         Dim sql As String = "select `URL` from links where `LinkID` = " & LinkID
-        Process.Start(db.GetValue(sql, "-9999"))
+        SurfTo(db.GetValue(sql, "-9999"))
         sql = Nothing
     End Sub
     Friend Sub SurfTo(ByVal URL As String)
-        Process.Start(URL)
+        ' Mono on Linux does not hand a URL given to Process.Start on to the desktop's opener, so
+        ' xdg-open is started by name there.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & URL & """")
+        Else
+            Process.Start(URL)
+        End If
     End Sub
 
     Friend Function Count(ByVal db As clsDB) As Integer
