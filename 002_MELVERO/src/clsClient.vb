@@ -235,11 +235,11 @@ Public Class clsClient
     End Function
 
     ''' <summary>
-    ''' Nothing for an Integer is 0, so an omitted PageNum or PageSize arrives as 0, like Count
-    ''' and Start in the other methods.
+    ''' Pages count from 1: PageSize rows are skipped for each page before PageNum. Nothing for an
+    ''' Integer is 0, so with both omitted every device is returned.
     ''' </summary>
     Public Function getMobileDevices(ByVal ClientID As Integer, Optional ByVal PageNum As Integer = Nothing, Optional ByVal PageSize As Integer = Nothing) As DataSet
-        Return modClient.getMobileDevices(ClientID, m_objDB, PageNum, PageSize)
+        Return modClient.getMobileDevices(ClientID, m_objDB, PageSize, (PageNum - 1) * PageSize)
     End Function
 
     Public Function getMobileDevicesDS(Optional ByVal ClientID As Integer = 0, Optional ByVal SearchName As String = "", Optional ByVal MobileID As Integer = 0, Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As DataSet

@@ -89,7 +89,7 @@ Imports System.Collections
     End Function
     Public Function getUsersA(Optional ByVal Seperator As String = "CHAR(0)") As ArrayList
         If Not G_Perm.SystemAccess(clsPermissions.UserPermissions.userread) Then Return New ArrayList
-        Dim sql As String = "SELECT CONVERT(CONCAT(`name`, '" & Seperator & "', userid) USING UTF8) FROM users WHERE Name<>'root' ORDER BY NAME"
+        Dim sql As String = "SELECT CONVERT(CONCAT(`name`, " & Seperator & ", userid) USING UTF8) FROM users WHERE Name<>'root' ORDER BY NAME"
         Return m_objDB.GetValues(sql)
     End Function
     Public Function getUserDR(ByVal UserID As Integer) As DataRow

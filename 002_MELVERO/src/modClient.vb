@@ -182,7 +182,7 @@ Module modClient
     End Function
 
     Friend Function getClientID(ByVal GUID As String, ByVal db As clsDB) As Integer
-        Dim sSQL As String = "select `ClientID` from clients where `GUID` = " & modDBHelper.CheckString(GUID, "")
+        Dim sSQL As String = "select `ClientID` from clients where `GUID` = " & modDBHelper.CheckString(GUID, " ")
         Return db.GetValue(sSQL, "-9999")
     End Function
 
@@ -209,7 +209,7 @@ Module modClient
     End Function
 
     Friend Function getComputersA(ByVal ClientID As Integer, ByVal db As clsDB, Optional ByVal Seperator As String = "CHAR(0)") As ArrayList
-        Dim sSQL As String = "select convert(CONCAT(`Name`,'" & Seperator & "', `ComputerID`,'" & Seperator & "',`UserName`,'" & Seperator & "',`LocationID`) using UTF8) from computers where `ClientID` = " & ClientID & G_Perm.ClientWhere("AND", False, "Computers", False, "") & " order by `Name`"
+        Dim sSQL As String = "select convert(CONCAT(`Name`," & Seperator & ", `ComputerID`," & Seperator & ",`UserName`," & Seperator & ",`LocationID`) using UTF8) from computers where `ClientID` = " & ClientID & G_Perm.ClientWhere("AND", False, "Computers", False, "") & " order by `Name`"
         Return db.GetValues(sSQL)
     End Function
 
@@ -259,7 +259,7 @@ Module modClient
     End Function
 
     Friend Function getLocationsDS(ByVal ClientID As Integer, ByVal db As clsDB, Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As DataSet
-        Dim sSQL As String = "select * from locations where `ClientID` = " & ClientID & " and locationid in (" & G_Perm.LocationList & ");"
+        Dim sSQL As String = "select * from locations where `ClientID` = " & ClientID & " and locationid in (" & G_Perm.LocationList & ")"
         sSQL &= db.Limit(Count, Start)
         Return db.ExecuteDataTable(sSQL)
     End Function
@@ -280,11 +280,11 @@ Module modClient
         Return db.Execute(sSQL)
     End Function
     Friend Function addProductKey(ByVal db As clsDB, ByVal ClientId As Integer, ByVal sProductName As String, ByVal sSerial As String, ByVal sProductKey As String, ByVal dExpireDate As Date, ByVal sComments As String) As Integer
-        Dim sSQL As String = "Insert into ProductKeys(ClientID, ProductName, Serial, License, ExpireDate, UseExpire, Notes) Values(" & ClientId & ",'" & MySqlHelper.EscapeString(sProductName) & "','" & MySqlHelper.EscapeString(sSerial) & "','" & MySqlHelper.EscapeString(sProductKey) & "','" & db.TimeFormat(dExpireDate) & "','" & MySqlHelper.EscapeString(sComments) & "')"
+        Dim sSQL As String = "Insert into ProductKeys(ClientID, ProductName, Serial, License, ExpireDate, Notes) Values(" & ClientId & ",'" & MySqlHelper.EscapeString(sProductName) & "','" & MySqlHelper.EscapeString(sSerial) & "','" & MySqlHelper.EscapeString(sProductKey) & "'," & db.TimeFormat(dExpireDate) & ",'" & MySqlHelper.EscapeString(sComments) & "')"
         Return db.Execute(sSQL)
     End Function
     Friend Function getPasswordsSearchDS(ByVal db As clsDB, Optional ByVal ClientID As Integer = 0, Optional ByVal SearchName As String = "", Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As DataSet
-        Dim sSQL As String = ("select PasswordID,Title,UserName,URL,CONVERT(AES_DECRYPT(`Password`,SHA(' " & ClientID + 1 & "')) USING UTF8) as Password,Notes,ExpireDate,Last_User,Last_Date,LocationID,ClientID From passwords ")
+        Dim sSQL As String = ("select PasswordID,Title,UserName,URL,CONVERT(AES_DECRYPT(`Password`,SHA(CONCAT(' ', `ClientID` + 1))) USING UTF8) as Password,Notes,ExpireDate,Last_User,Last_Date,LocationID,ClientID From passwords ")
         Dim sSearch As String = MySqlHelper.EscapeString(SearchName)
         If ClientID > 0 Then
             sSQL &= "where `ClientID`=" & ClientID
@@ -388,13 +388,13 @@ Module modClient
             sSQL &= "and a.MobileID = " & MobileID & " "
         Else
             If SearchName <> "" Then
-                sSQL &= "and a.Name like '%" & modDBHelper.CheckString(SearchName, "") & "%' "
+                sSQL &= "and d.DeviceName like '%" & modDBHelper.CheckString(SearchName, "") & "%' "
             End If
             If ClientID > 0 Then
                 sSQL &= "and a.clientid = " & ClientID & " "
             End If
         End If
-        sSQL &= "Order by a.DeviceName"
+        sSQL &= "Order by d.DeviceName"
         sSQL &= db.Limit(Count, Start)
         Return db.ExecuteDataTable(sSQL)
 
