@@ -8,7 +8,7 @@ Module modContact
         Dim SQL As String
         With Contact
             SQL = "insert into contacts (`LocationID`, `ClientID`, `Firstname`, `LastName`, `Address1`, `Address2`, "
-            SQL &= "`City`, `State`, `Zip`, `Phone`, `Cell`, `Fax`, `Pager`, `Email`, `MSN`, `AIM`, `ICQ`, `NetBoisName`, `Last_Date`, `Last_User`, `ExternalID`, `GUID`) "
+            SQL &= "`City`, `State`, `Zip`, `Phone`, `Cell`, `Fax`, `Pager`, `Email`, `MSN`, `AIM`, `ICQ`, `NetBiosName`, `Last_Date`, `Last_User`, `ExternalID`, `GUID`) "
             SQL &= "Values("
             SQL &= .LocationID & ","
             SQL &= .ClientID & ","
@@ -103,7 +103,7 @@ Module modContact
             SQL &= "`MSN`=" & CheckString(.MSN, ",")
             SQL &= "`AIM`=" & CheckString(.AIM, ",")
             SQL &= "`ICQ`=" & CheckString(.ICQ, ",")
-            SQL &= "`NetBoisName`=" & CheckString(.NetBiosName, ",")
+            SQL &= "`NetBiosName`=" & CheckString(.NetBiosName, ",")
             SQL &= "`Last_Date`=" & db.TimeFormat(.Last_Date) & ","
             SQL &= "`Last_User`=" & CheckString(.Last_User, ",")
             SQL &= "`ExternalID`=" & .ExternalID & ","

@@ -1,0 +1,38 @@
+''' <summary>
+''' Locations (J5) through clsAPI.Location.
+''' </summary>
+Public Class LocationTests
+
+    <Fact>
+    Public Sub CreateLoadSaveListsAndPasswords()
+        Dim api As clsAPI = TestDb.Login()
+        Dim n As String = Guid.NewGuid.ToString
+        Dim client As Integer = CInt(TestDb.Query("INSERT INTO clients (Name) VALUES (@p0); SELECT LAST_INSERT_ID()", n).Rows(0)(0))
+        Dim id As Integer = api.Location.Create(New clsLocationInfo With {.ClientID = client, .ContactID = 5, .Name = n, .City = "A", .Last_Date = Now})
+        Assert.Equal(n, TestDb.Query("SELECT Name FROM locations WHERE LocationID = @p0", id).Rows(0)(0))
+        Dim l As clsLocationInfo = api.Location.Load_byID(id)
+        l.City = "B"
+        api.Location.Save(l)
+        Assert.Equal("B", TestDb.Query("SELECT City FROM locations WHERE LocationID = @p0", id).Rows(0)(0))
+        Assert.Equal(client, api.Location.getClientID(id))
+        Assert.Equal(5, api.Location.getContactID(id))
+        Assert.Equal(n, api.Location.getName(id))
+        Assert.Equal("B", api.Location.getLocationDR(id)("City"))
+        Assert.True(api.Location.getLocationsA().Contains(n & vbNullChar & id))
+        Assert.Single(api.Location.DataSet().Tables(0).Select("LocationID = " & id))
+
+        TestDb.Query("INSERT INTO computers (LocationID, Name) VALUES (@p0, @p1); INSERT INTO networkdevices (LocationID, Name) VALUES (@p0, @p1); " &
+            "INSERT INTO scheduledcommands (LocationID) VALUES (@p0)", id, n)
+        Dim lo As clsLocation = api.Location
+        Assert.Equal(n & vbNullChar, lo.getComputersA(id)(0).ToString.Substring(0, n.Length + 1))
+        Assert.Equal(n & vbNullChar, lo.getNetworkDevicesA(id)(0).ToString.Substring(0, n.Length + 1))
+        Assert.Single(lo.getScheduledCommandsA(id))
+        For Each ds As DataSet In {lo.getComputersDS(id), lo.getNetworkDevicesDS(id), lo.getScheduledCommandsDS(id)}
+            Assert.Equal(1, ds.Tables(0).Rows.Count)
+        Next
+
+        api.Client.addPassword(client, id, "t", "u", "url", "secret", "")
+        Assert.StartsWith("secret" & vbNullChar, lo.getPasswordsA(id)(0))
+        Assert.Equal("secret", Text.Encoding.UTF8.GetString(lo.getPasswordsDS(id).Tables(0).Rows(0)("Password")))
+    End Sub
+End Class
