@@ -51,7 +51,7 @@ Public Class clsMobileDevice
         setStatus = -9999
         Try
             Dim query As String = String.Format("UPDATE mobiledevices SET PropertyStatus={0} WHERE MobileId={1}", argStatus, argMobileId)
-            setStatus = m_objDB.ExecuteL(query)
+            setStatus = m_objDB.Execute(query)
         Catch ex As Exception
             Throw ex
         End Try

@@ -45,8 +45,8 @@ Module modAlert
             tmp &= CheckString(CStr(id), " ")
         End If
         sql = "select * from alerts " & tmp
-        sql &= db.Limit(count, start)
         sql &= " order by AlertDate desc"
+        sql &= db.Limit(count, start)
         Return db.ExecuteDataTable(sql)
     End Function
 End Module
