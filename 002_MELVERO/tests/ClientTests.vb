@@ -5,46 +5,42 @@ Public Class ClientTests
 
     <Fact>
     Public Sub CreateLoadSaveListRelatedListsPasswordsAndKeys()
-        Dim api As clsAPI = TestDb.Login()
+        Dim cl As clsClient = TestDb.Login().Client
         Dim n As String = "c" & Guid.NewGuid.ToString("N")
-        Dim id As Integer = api.Client.Create(New clsClientInfo With {.Name = n, .GUID = n, .City = "A", .Last_Date = Now})
-        Assert.Equal(n, TestDb.Query("SELECT Name FROM clients WHERE ClientID = @p0", id).Rows(0)(0))
-        Dim c As clsClientInfo = api.Client.Load_byGUID(n)
+        Dim id As Integer = cl.Create(New clsClientInfo With {.Name = n, .GUID = n, .Last_Date = Now})
+        Dim c As clsClientInfo = cl.Load_byGUID(n)
         c.ExternalID = id + 1000000
         c.City = "B"
-        api.Client.Save(c)
-        Assert.Equal("B", api.Client.Load_byExternalID(id + 1000000).City)
-        Assert.Equal(n, api.Client.Load_byID(id).Name)
-        Assert.Equal(id, api.Client.getClientID(id + 1000000))
-        Assert.Equal(n, api.Client.getName(id))
-        Assert.Equal("B", api.Client.getClientDR(id)("City"))
-        Assert.True(api.Client.getClientsA().Contains(n & vbNullChar & id))
-        Assert.Single(api.Client.DataSet().Tables(0).Select("ClientID = " & id))
-        Assert.Single(api.Client.getClientsByLettersDS().Tables("ClientsAE").Select("ClientID = " & id))
+        cl.Save(c)
+        Assert.Equal(n & "B", TestDb.Query("SELECT CONCAT(Name, City) FROM clients WHERE ClientID = @p0", id).Rows(0)(0))
+        Assert.Equal(n, cl.Load_byExternalID(id + 1000000).Name)
+        Assert.Equal(n, cl.Load_byID(id).Name)
+        Assert.Equal(id, cl.getClientID(id + 1000000))
+        Assert.Equal(n, cl.getName(id))
+        Assert.Equal("B", cl.getClientDR(id)("City"))
+        Assert.True(cl.getClientsA().Contains(n & vbNullChar & id))
+        Assert.Single(cl.DataSet().Tables(0).Select("ClientID = " & id))
+        Assert.Single(cl.getClientsByLettersDS().Tables("ClientsAE").Select("ClientID = " & id))
 
         TestDb.Query("INSERT INTO locations (ClientID, Name) VALUES (@p0, @p1); INSERT INTO computers (ClientID, LocationID, Name) VALUES (@p0, LAST_INSERT_ID(), @p1); " &
             "INSERT INTO agents (ClientID, Name) VALUES (@p0, @p1); INSERT INTO alerts (ClientID) VALUES (@p0); INSERT INTO contacts (ClientID, LastName) VALUES (@p0, @p1); " &
             "INSERT INTO documents (ClientID, Name) VALUES (@p0, @p1); INSERT INTO projects (ClientID, Name) VALUES (@p0, @p1); INSERT INTO tickets (ClientID, Subject) VALUES (@p0, @p1); " &
             "INSERT INTO timeslips (ClientID) VALUES (@p0); INSERT INTO users (ClientID, Name) VALUES (@p0, @p1); INSERT INTO mobiledevices (ClientID) VALUES (@p0)", id, n)
-        Dim cl As clsClient = api.Client
         Dim lists() As ArrayList = {cl.getAgentsA(id), cl.getAlertsA(id), cl.getComputersA(id), cl.getContactsA(id), cl.getDocumentsA(id), cl.getLocationsA(id), cl.getProjectsA(id), cl.getTicketsA(id), cl.getTimeSlipsA(id), cl.getUsersA(id)}
         Dim sets() As DataSet = {cl.getAgentsDS(id), cl.getAlertsDS(id), cl.getComputersDS(id), cl.getContactsDS(id), cl.getDocumentsDS(id), cl.getLocationsDS(id), cl.getProjectsDS(id), cl.getTicketsDS(id), cl.getTimeSlipsDS(id), cl.getUsersDS(id), cl.getMobileDevices(id), cl.getMobileDevicesDS(id)}
-        For i As Integer = 0 To lists.Length - 1
-            Assert.True(lists(i).Count = 1, "list " & i)
-        Next
         For i As Integer = 0 To sets.Length - 1
-            Assert.True(sets(i).Tables(0).Rows.Count = 1, "data set " & i)
+            Assert.True(sets(i).Tables(0).Rows.Count = 1 AndAlso (i >= lists.Length OrElse lists(i).Count = 1), "list " & i)
         Next
 
-        api = LoginWithRights(id)
+        cl = LoginWithRights(id).Client
         Try
-            api.Client.addPassword(id, 0, "t", "u", "url", "secret", "notes")
-            api.Client.addProductKey(id, "prod", "serial", "key", Now, "notes")
-            Assert.StartsWith("secret" & vbNullChar, api.Client.getPasswordsA(id)(0))
-            Assert.Equal("secret", api.Client.getPasswordsDS(id).Tables(0).Rows(0)("Password"))
-            Assert.Equal("secret", api.Client.getPasswordsSearchDS(id, "url").Tables(0).Rows(0)("Password"))
-            Assert.StartsWith("prod" & vbNullChar, api.Client.getProductKeysA(id)(0))
-            Assert.Equal("key", api.Client.getProductKeysDS(id).Tables(0).Rows(0)("License"))
+            cl.addPassword(id, 0, "t", "u", "url", "secret", "")
+            cl.addProductKey(id, "prod", "serial", "key", Now, "")
+            Assert.StartsWith("secret" & vbNullChar, cl.getPasswordsA(id)(0))
+            Assert.Equal("secret", cl.getPasswordsDS(id).Tables(0).Rows(0)("Password"))
+            Assert.Equal("secret", cl.getPasswordsSearchDS(id, "url").Tables(0).Rows(0)("Password"))
+            Assert.StartsWith("prod" & vbNullChar, cl.getProductKeysA(id)(0))
+            Assert.Equal("key", cl.getProductKeysDS(id).Tables(0).Rows(0)("License"))
         Finally
             NoRights()
         End Try
@@ -101,30 +97,21 @@ Public Class ClientTests
     End Sub
 
     <Fact>
-    Public Sub MobileDevicesAreSearchedAndSortedByTheirInfoName()
+    Public Sub MobileDevicesAreSearchedSortedAndPagedByTheirInfoName()
         Dim n As String = Guid.NewGuid.ToString
-        NewDevices(NewClient(n), n & "b", n & "a")
-        Assert.Equal(n & "a," & n & "b", Names(TestDb.Login().Client.getMobileDevicesDS(0, n)))
-    End Sub
-
-    <Fact>
-    Public Sub MobileDevicesOfAClientComeInPages()
-        Dim id As Integer = NewClient(Guid.NewGuid.ToString)
-        NewDevices(id, "c", "a", "b")
-        Dim api As clsAPI = TestDb.Login()
-        Assert.Equal("a,b", Names(api.Client.getMobileDevices(id, 1, 2)))
-        Assert.Equal("c", Names(api.Client.getMobileDevices(id, 2, 2)))
+        Dim id As Integer = NewClient(n)
+        For Each name As String In {"c", "a", "b"}
+            TestDb.Query("INSERT INTO mobiledevices (ClientID) VALUES (@p0); INSERT INTO mobiledeviceinfo (MobileID, DeviceName) VALUES (LAST_INSERT_ID(), @p1)", id, n & name)
+        Next
+        Dim cl As clsClient = TestDb.Login().Client
+        Assert.Equal(n & "a," & n & "b," & n & "c", Names(cl.getMobileDevicesDS(0, n)))
+        Assert.Equal(n & "a," & n & "b", Names(cl.getMobileDevices(id, 1, 2)))
+        Assert.Equal(n & "c", Names(cl.getMobileDevices(id, 2, 2)))
     End Sub
 
     Private Shared Function NewClient(ByVal name As String) As Integer
         Return CInt(TestDb.Query("INSERT INTO clients (Name, GUID) VALUES (@p0, @p0); SELECT LAST_INSERT_ID()", name).Rows(0)(0))
     End Function
-
-    Private Shared Sub NewDevices(ByVal clientID As Integer, ByVal ParamArray names() As String)
-        For Each name As String In names
-            TestDb.Query("INSERT INTO mobiledevices (ClientID) VALUES (@p0); INSERT INTO mobiledeviceinfo (MobileID, DeviceName) VALUES (LAST_INSERT_ID(), @p1)", clientID, name)
-        Next
-    End Sub
 
     Private Shared Function Names(ByVal ds As DataSet) As String
         Dim items As New List(Of String)
@@ -134,10 +121,7 @@ Public Class ClientTests
         Return String.Join(",", items)
     End Function
 
-    ''' <summary>
-    ''' Logs in again with a user class of ClassConfig and userread that has every right on the
-    ''' client. Rights are built at Login, so the client must exist first. NoRights undoes it.
-    ''' </summary>
+    ''' <summary>Logs in with a user class of ClassConfig, userread and every right on the client (made before Login).</summary>
     Private Shared Function LoginWithRights(ByVal clientID As Integer) As clsAPI
         Dim userClass As Object = TestDb.Query("INSERT INTO userclasses (Permissions) VALUES (262148); SELECT LAST_INSERT_ID()").Rows(0)(0)
         TestDb.Query("UPDATE clients SET Permissions = @p0 WHERE ClientID = @p0; INSERT INTO permissions (PermID, ClassID, Permission) VALUES (@p0, @p1, 4294967295); " &

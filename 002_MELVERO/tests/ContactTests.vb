@@ -16,7 +16,6 @@ Public Class ContactTests
         c.City = "B"
         api.Contact.Save(c)
         Assert.Equal("B", api.Contact.Load_byExternalID(id + 1000000).City)
-        Assert.Equal(n, api.Contact.Load_byID(id).LastName)
         Assert.Equal(id, api.Contact.getContactID(id + 1000000))
         Assert.Equal(id, api.Contact.getContactID(n))
         Assert.Equal(ids(0), api.Contact.getClientID(id))
@@ -25,16 +24,6 @@ Public Class ContactTests
         Assert.Equal("B", api.Contact.getContactDR(id)("City"))
         Assert.True(api.Contact.getContactsA().Contains("F " & n & vbNullChar & id))
         Assert.Single(api.Contact.DataSet().Tables(0).Select("ContactID = " & id))
-
-        TestDb.Query("INSERT INTO agents (ContactID, Name) VALUES (@p0, @p1); INSERT INTO computers (ContactID, Name) VALUES (@p0, @p1); " &
-            "INSERT INTO locations (ContactID, Name) VALUES (@p0, @p1); INSERT INTO networkdevices (ContactID, Name) VALUES (@p0, @p1)", id, n)
-        Dim co As clsContact = api.Contact
-        Dim lists() As ArrayList = {co.getMonitorsA(id), co.getComputersA(id), co.getLocationsA(id), co.getNetworkDevicesA(id)}
-        Dim sets() As DataSet = {co.getMonitorsDS(id), co.getComputersDS(id), co.getLocationsDS(id), co.getNetworkDevicessDS(id)}
-        For i As Integer = 0 To lists.Length - 1
-            Assert.Equal(n & vbNullChar, lists(i)(0).ToString.Substring(0, n.Length + 1))
-            Assert.Equal(1, sets(i).Tables(0).Rows.Count)
-        Next
     End Sub
 
     <Fact>

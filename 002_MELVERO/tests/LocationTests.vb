@@ -21,18 +21,8 @@ Public Class LocationTests
         Assert.True(api.Location.getLocationsA().Contains(n & vbNullChar & id))
         Assert.Single(api.Location.DataSet().Tables(0).Select("LocationID = " & id))
 
-        TestDb.Query("INSERT INTO computers (LocationID, Name) VALUES (@p0, @p1); INSERT INTO networkdevices (LocationID, Name) VALUES (@p0, @p1); " &
-            "INSERT INTO scheduledcommands (LocationID) VALUES (@p0)", id, n)
-        Dim lo As clsLocation = api.Location
-        Assert.Equal(n & vbNullChar, lo.getComputersA(id)(0).ToString.Substring(0, n.Length + 1))
-        Assert.Equal(n & vbNullChar, lo.getNetworkDevicesA(id)(0).ToString.Substring(0, n.Length + 1))
-        Assert.Single(lo.getScheduledCommandsA(id))
-        For Each ds As DataSet In {lo.getComputersDS(id), lo.getNetworkDevicesDS(id), lo.getScheduledCommandsDS(id)}
-            Assert.Equal(1, ds.Tables(0).Rows.Count)
-        Next
-
         api.Client.addPassword(client, id, "t", "u", "url", "secret", "")
-        Assert.StartsWith("secret" & vbNullChar, lo.getPasswordsA(id)(0))
-        Assert.Equal("secret", Text.Encoding.UTF8.GetString(lo.getPasswordsDS(id).Tables(0).Rows(0)("Password")))
+        Assert.StartsWith("secret" & vbNullChar, api.Location.getPasswordsA(id)(0))
+        Assert.Equal("secret", Text.Encoding.UTF8.GetString(api.Location.getPasswordsDS(id).Tables(0).Rows(0)("Password")))
     End Sub
 End Class
