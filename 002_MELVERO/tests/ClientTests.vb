@@ -5,7 +5,7 @@ Public Class ClientTests
 
     <Fact>
     Public Sub CreateLoadSaveListRelatedListsPasswordsAndKeys()
-        Dim cl As clsClient = TestDb.Login().Client
+        Dim cl As clsClient = LoginWithRights(0).Client
         Dim n As String = "c" & Guid.NewGuid.ToString("N")
         Dim id As Integer = cl.Create(New clsClientInfo With {.Name = n, .GUID = n, .Last_Date = Now})
         Dim c As clsClientInfo = cl.Load_byGUID(n)
@@ -72,7 +72,11 @@ Public Class ClientTests
     Public Sub LocationsOfAClientTakeALimit()
         Dim id As Integer = NewClient(Guid.NewGuid.ToString)
         TestDb.Query("INSERT INTO locations (ClientID, Name) VALUES (@p0, 'a'), (@p0, 'b')", id)
-        Assert.Equal(1, TestDb.Login().Client.getLocationsDS(id, 1).Tables(0).Rows.Count)
+        Try
+            Assert.Equal(1, LoginWithRights(id).Client.getLocationsDS(id, 1).Tables(0).Rows.Count)
+        Finally
+            NoRights()
+        End Try
     End Sub
 
     <Fact>

@@ -13,9 +13,9 @@ Public Class SqlTests
         Assert.Equal(blob, CType(TestDb.Query("SELECT Attachment FROM ticketdata WHERE Address = @p0", name).Rows(0)(0), Byte()))
 
         Dim csv As String = IO.Path.GetTempFileName()
-        IO.File.WriteAllText(csv, "Name,Notes" & vbLf & name & ",""first, quoted""" & vbLf & "# a comment" & vbLf & name & ",second" & vbLf)
-        db.Import("INSERT INTO mastergroups (Name, Notes)", csv, "", ",")
-        Dim rows As DataTable = TestDb.Query("SELECT Notes FROM mastergroups WHERE Name = @p0 ORDER BY GroupID", name)
+        IO.File.WriteAllText(csv, "Name,Category" & vbLf & name & ",""first, quoted""" & vbLf & "# a comment" & vbLf & name & ",second" & vbLf)
+        db.Import("INSERT INTO links (Name, Category)", csv, "", ",")
+        Dim rows As DataTable = TestDb.Query("SELECT Category FROM links WHERE Name = @p0 ORDER BY LinkID", name)
         Assert.Equal({"first, quoted", "second"}, rows.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString).ToArray)
     End Sub
 End Class
