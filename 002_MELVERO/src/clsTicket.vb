@@ -184,7 +184,7 @@ Public Class clsTicket
     End Function
 
     Public Function SendEMail(ByVal Body As String, ByVal Subject As String, ByVal ToEmail As String, ByVal ccEmail As String, ByVal Attach As String, ByVal Username As String) As Boolean
-        Return SendTicketEMail(Body, Subject, ToEmail, ccEmail, Attach, m_objdb, Username)
+        Return SendTicketEMail(Body, Subject, ccEmail, ToEmail, Attach, m_objdb, Username)
     End Function
 
     Public Function GenerateSupportMessage(ByVal Subject As String, ByVal TicketID As Integer) As String
@@ -204,7 +204,7 @@ Public Class clsTicket
     ''' <summary>
     ''' Page and PageSize of 0 are passed through unchanged.
     ''' </summary>
-    Function getUnAssignedTicketsA(Optional ByVal CommaSeperatedTicketStatus As String = "1,2,3", Optional ByVal Seperator As String = "|", Optional ByVal Page As Integer = 0, Optional ByVal PageSize As Integer = 0) As ArrayList
+    Function getUnAssignedTicketsA(Optional ByVal CommaSeperatedTicketStatus As String = "1,2,3", Optional ByVal Seperator As String = "'|'", Optional ByVal Page As Integer = 0, Optional ByVal PageSize As Integer = 0) As ArrayList
         Return modTicket.getUnAssignedTicketsA(m_objdb, CommaSeperatedTicketStatus, Seperator, Page, PageSize)
     End Function
 

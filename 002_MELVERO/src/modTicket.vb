@@ -65,6 +65,7 @@ Public Module modTicket
         Try
             Dim attach As Byte() = GetFileasByte(Filename)
             MySqlHelperCommandExecute(sqlconn, "Update TicketData Set Attachment=?alfa Where TicketDataID=" & TicketDataID, "?alfa", attach)
+            Return attach.Length
         Catch ex As Exception
         End Try
     End Function
@@ -341,7 +342,7 @@ Public Module modTicket
     Friend Function Prop(ByVal Name As String, ByVal DefaultValue As String, ByVal Conn As clsDB) As String
         Try
             Dim DBValue As String = MySqlHelperExecuteScalar(Conn, "Select Value From Properties Where Name='" & Name.Replace("\", "\\").Replace("'", "''") & "';")
-            If DBValue Is Nothing Then
+            If DBValue Is Nothing OrElse DBValue = "-9999" Then
                 Return DefaultValue
             Else
                 Return DBValue
@@ -1130,7 +1131,7 @@ SkipNormal2:
     Friend Function getTicketDataDS(ByVal TicketID As Integer, ByVal db As clsDB, Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As DataSet
         Dim sql As String = "select TicketDataID,TicketID,(select TicketDataType from ticketdatatypes where TicketDataID = DataType) as 'DataType',"
         sql &= "Data,Attachment,Address,UserID,(select Name from users where users.UserID = ticketdata.UserID) as 'UserName',TicketDataDate from ticketdata where TicketID = " & TicketID
-        sql &= db.Limit(Count, Start) & " order by TicketDataDate desc"
+        sql &= " order by TicketDataDate desc" & db.Limit(Count, Start)
         Return db.ExecuteDataTable(sql)
     End Function
 
