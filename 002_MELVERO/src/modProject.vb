@@ -77,7 +77,7 @@ Module modProject
 		Return db.Execute(SQLText)
 	End Function
 	Friend Function getTicketsA(ByVal ProjectID As Integer, ByVal db As clsDB, Optional ByVal Seperator As String = "CHAR(0)") As System.Collections.ArrayList
-		Dim SqlText As String = "select convert(CONCAT(`Name`," & Seperator & ",`TicketID`) using latin1) from tickets where `ProjectID` = " & ProjectID & " order by `Name`"
+		Dim SqlText As String = "select convert(CONCAT(`Subject`," & Seperator & ",`TicketID`) using latin1) from tickets where `ProjectID` = " & ProjectID & " order by `Subject`"
 		Return db.GetValues(SQLText)
 	End Function
 	Friend Function getTicketsDS(ByVal ProjectID As Integer, ByVal db As clsDB, Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As System.Data.DataSet
@@ -91,6 +91,7 @@ Module modProject
 	End Function
 	Friend Function getTimeSlipsDS(ByVal ProjectID As Integer, ByVal db As clsDB, Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As System.Data.DataSet
 		Dim SqlText As String = "select * from timeslips where `ProjectID` = " & ProjectID
+		SqlText &= db.Limit(Count, Start)
 		Return db.ExecuteDataTable(SqlText)
 	End Function
 	Friend Function getProjectsDS(ByVal db As clsDB, Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As System.Data.DataSet
