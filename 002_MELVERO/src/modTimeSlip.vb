@@ -159,7 +159,7 @@ Module modTimeSlip
     ''' </summary>
     Friend Function Done(ByVal TimeSlipID As Integer, ByVal db As clsDB) As Boolean
         Dim SQL As String = "select `Done` from timeslips where `TimeSlipID`=" & TimeSlipID
-        Return db.GetValue(SQL, "-9999")
+        Return db.GetValue(SQL, "0")
     End Function
 
     ''' <summary>

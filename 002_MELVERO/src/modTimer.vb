@@ -159,7 +159,7 @@ Module modTimer
     Friend Function setLocation(ByVal UserID As Integer, ByVal TicketID As Integer, ByVal db As clsDB) As Integer
         Dim ClientID As Integer = db.GetValue("Select ClientID From Tickets Where TicketID=" & TicketID, "-9999")
         If ClientID > 0 Then
-            db.Execute("Update users_extend Set Status=3,ClientID=" & ClientID & ",StatusMSG='' where UserID=" & UserID)
+            Return db.Execute("Update users_extend Set Status=3,ClientID=" & ClientID & ",StatusMSG='' where UserID=" & UserID)
         End If
     End Function
 #End Region
