@@ -223,7 +223,7 @@ Imports System.Collections
     End Property
     Public ReadOnly Property TicketDataA(Optional ByVal Seperator As String = "CHAR(0)") As ArrayList
         Get
-            Return m_objDB.GetValues("select CONCAT(`TicketID`," & Seperator & ",`TicketDataID`) from ticketdata where `UserID`=" & CStr(Me.ID))
+            Return m_objDB.GetValues("select convert(CONCAT(`TicketID`," & Seperator & ",`TicketDataID`) using latin1) from ticketdata where `UserID`=" & CStr(Me.ID))
         End Get
     End Property
     Public ReadOnly Property TicketDataDS() As DataSet
@@ -287,7 +287,7 @@ Imports System.Collections
     End Property
     Public ReadOnly Property TimeSlipsA(Optional ByVal Seperator As String = "CHAR(0)") As ArrayList
         Get
-            Return m_objDB.GetValues("select CONCAT(`Hours`,':',`Mins`," & Seperator & ",`TimeSlipID`) from timeslips where `UserID`=" & CStr(Me.ID))
+            Return m_objDB.GetValues("select convert(CONCAT(`Hours`,':',`Mins`," & Seperator & ",`TimeSlipID`) using latin1) from timeslips where `UserID`=" & CStr(Me.ID))
         End Get
     End Property
     Public ReadOnly Property TimeSlipsDS() As DataSet
