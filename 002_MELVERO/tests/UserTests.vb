@@ -23,7 +23,7 @@ Public Class UserTests
 
         Dim client As Integer = CInt(TestDb.Query("INSERT INTO clients (Name) VALUES (@p0); SELECT LAST_INSERT_ID()", "c" & u).Rows(0)(0))
         Dim ticket As Integer = api.Ticket.Create(client, 0, 0, "r" & u, "", "s" & u, clsTicket.TicketPriority.Low, "", UserID:=me_)
-        Dim st As Integer = 100000 + New Random().Next(800000)
+        Dim st As Integer = 1000000 + ticket
         TestDb.Query("INSERT INTO ticketstatus VALUES (@p0, @p1); UPDATE tickets SET Status=@p0 WHERE TicketID=@p2", st, "st" & u, ticket)
         Assert.Equal({"s" & u & "|" & ticket & "|c" & u & "|st" & u & "|r" & u}, api.User.TicketsA("'|'", st.ToString).ToArray)
         Assert.Equal("s" & u, api.User.TicketsDS(ticket).Tables(0).Rows(0)("Subject"))
