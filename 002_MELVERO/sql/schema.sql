@@ -197,16 +197,22 @@ CREATE TABLE ticketstatus (
   TicketStatusID INT NOT NULL PRIMARY KEY,
   TicketStatus VARCHAR(255) NOT NULL DEFAULT ''
 );
+INSERT INTO ticketstatus VALUES (1,'New'),(2,'Open'),(3,'Stalled'),(4,'Resolved'),(5,'Billed'),(6,'Combined');
 
 CREATE TABLE ticketpriority (
   Priority INT NOT NULL PRIMARY KEY,
   Name VARCHAR(255) NOT NULL DEFAULT ''
 );
+INSERT INTO ticketpriority VALUES (0,'Ignore'),(1,'Lowest'),(2,'Very Low'),(3,'Really Low'),(4,'Lower'),(5,'Low'),(6,'Fairly Low'),(9,'Below Normal'),(10,'Normal'),
+  (11,'Above Normal'),(12,'Important'),(13,'Very Important'),(14,'High'),(15,'Very High'),(16,'Urgent'),(17,'Critical'),(18,'Urgent Critical'),(19,'Emergency');
 
 CREATE TABLE ticketdatatypes (
   TicketDataID INT NOT NULL PRIMARY KEY,
   TicketDataType VARCHAR(255) NOT NULL DEFAULT ''
 );
+INSERT INTO ticketdatatypes VALUES (1,'Create'),(2,'Response'),(3,'Comment Added'),(4,'Ticket Assigned'),(5,'Ticket Opened'),(6,'Ticket Finish'),(7,'Appointment'),
+  (8,'Follow Up'),(9,'Work Item'),(10,'Ticket Elevate'),(11,'Attachment'),(12,'Equipment Taken'),(13,'Equipment Returned'),(14,'Survey Taken'),(15,'Parts Ordered'),
+  (16,'Parts Arrived'),(17,'Quote Request'),(18,'Quote Sent'),(19,'Quote Approved'),(20,'Quote Declined');
 
 CREATE TABLE projects (
   ProjectID INT NOT NULL AUTO_INCREMENT PRIMARY KEY,

@@ -33,6 +33,7 @@ Public Class PermissionsTests
 
         perm.GetAccessGroups = "0"
         Assert.Equal("0", perm.AccessGroups)
+        TestDb.Query("DELETE FROM mastergroups WHERE Name LIKE @p0", name)
     End Sub
 
     <Fact>
@@ -45,5 +46,6 @@ Public Class PermissionsTests
         Assert.Equal("", root.ClientWhere("AND"))
         Dim groups As DataSet = api.SQL.ExecuteDataTable("Select GroupID From MasterGroups Where GroupID in (" & root.AccessGroups.Trim(","c) & ")")
         Assert.Contains(groups.Tables(0).Rows.Cast(Of DataRow), Function(r) CInt(r(0)) = groupId)
+        TestDb.Query("DELETE FROM mastergroups WHERE GroupID = @p0", groupId)
     End Sub
 End Class

@@ -162,6 +162,7 @@ Public Class PluginTests
         Assert.Equal("zip", TestDb.Query("SELECT Zip FROM clients WHERE ClientID = @p0", clientID).Rows(0)(0))
         Dim linkID As Integer = host.SetSQLWithID("INSERT INTO links (Name) VALUES ('" & name & "')")
         Assert.Equal(name, TestDb.Query("SELECT Name FROM links WHERE LinkID = @p0", linkID).Rows(0)(0))
+        TestDb.Query("DELETE FROM mastergroups WHERE Name = @p0", name)
     End Sub
 
     <Fact>

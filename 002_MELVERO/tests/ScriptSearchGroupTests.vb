@@ -99,5 +99,6 @@ Public Class ScriptSearchGroupTests
             Assert.Equal({tag & "a", tag & "b"}, names(api.Groups.getGroups(, tag)))
             Assert.Equal({tag & "b"}, names(api.Groups.getGroups(, tag, 1, 1)))
         End Sub)
+        TestDb.Query("DELETE FROM mastergroups WHERE Name LIKE @p0", tag & "%")
     End Sub
 End Class

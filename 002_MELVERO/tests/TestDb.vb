@@ -2,6 +2,7 @@ Imports MySql.Data.MySqlClient
 
 ''' <summary>
 ''' The loopback database the tests run against, from the MELVERO_DB_* environment settings.
+''' Tests that add groups remove them: with no groups defined, a named user sees every client.
 ''' </summary>
 Public Module TestDb
     Public Function Setting(ByVal name As String) As String

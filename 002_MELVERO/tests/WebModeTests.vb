@@ -58,5 +58,6 @@ Public Class WebModeTests
         Assert.True(perm.ClientAccess(clsPermissions.ClientPermissions.EditInfo, clientID))
         Assert.False(perm.ClientAccess(clsPermissions.ClientPermissions.SendCommands, clientID))
         Assert.True(perm.GroupAccess(clsPermissions.ComputerPermissions.EditInfo, groupID))
+        TestDb.Query("DELETE FROM mastergroups WHERE Name LIKE @p0", tag)
     End Sub
 End Class
