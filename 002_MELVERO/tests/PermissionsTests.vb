@@ -1,9 +1,5 @@
 Public Class PermissionsTests
 
-    Private Shared Function NewId(ByVal sql As String, ParamArray args() As Object) As Integer
-        Return CInt(TestDb.Query(sql & "; SELECT LAST_INSERT_ID()", args).Rows(0)(0))
-    End Function
-
     <Fact>
     Public Sub NamedUserGetsTheRightsOfItsClassesGroupsAndClients()
         Dim api As clsAPI = TestDb.Login()

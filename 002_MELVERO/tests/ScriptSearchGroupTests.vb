@@ -15,10 +15,6 @@ Public Class ScriptSearchGroupTests
         End Try
     End Sub
 
-    Private Shared Function NewID(ByVal sql As String, ParamArray args() As Object) As Integer
-        Return CInt(TestDb.Query(sql & "; select last_insert_id()", args).Rows(0)(0))
-    End Function
-
     Private Shared Function Scheduled(ByVal scriptID As Integer) As DataTable
         Return TestDb.Query("select ComputerID, LocationID, ClientID, GroupID, Parameters, Priority from scheduledscripts where ScriptID=@p0 order by ComputerID desc, LocationID desc, ClientID desc", scriptID)
     End Function

@@ -38,6 +38,11 @@ Public Module TestDb
         End Using
     End Function
 
+    ''' <summary>Runs an INSERT and answers the id it made.</summary>
+    Public Function NewId(ByVal sql As String, ParamArray args() As Object) As Integer
+        Return CInt(Query(sql & "; SELECT LAST_INSERT_ID()", args).Rows(0)(0))
+    End Function
+
     Public Function ConnectionString() As String
         Return "Server=" & Setting("SERVER") & ";Port=" & Setting("PORT") & ";Database=" & Setting("NAME") & ";User Id=" & Setting("USER") & ";Password=" & Setting("PASSWORD") & ";Pooling=False;Convert Zero Datetime=True"
     End Function
