@@ -114,7 +114,7 @@ Public Class ClientTests
     End Sub
 
     Private Shared Function NewClient(ByVal name As String) As Integer
-        Return CInt(TestDb.Query("INSERT INTO clients (Name, GUID) VALUES (@p0, @p0); SELECT LAST_INSERT_ID()", name).Rows(0)(0))
+        Return TestDb.NewId("INSERT INTO clients (Name, GUID) VALUES (@p0, @p0)", name)
     End Function
 
     Private Shared Function Names(ByVal ds As DataSet) As String

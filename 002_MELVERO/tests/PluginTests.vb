@@ -47,13 +47,9 @@ Public Class PluginTests
         Return found(0)
     End Function
 
-    Private Shared Function NewRow(ByVal table As String, ByVal idColumn As String, ByVal nameColumn As String, ByVal name As String, Optional ByVal form As Integer = 0) As Integer
-        If form = 0 Then
-            TestDb.Query("INSERT INTO " & table & " (" & nameColumn & ") VALUES (@p0)", name)
-        Else
-            TestDb.Query("INSERT INTO " & table & " (" & nameColumn & ", Form) VALUES (@p0, @p1)", name, form)
-        End If
-        Return CInt(TestDb.Query("SELECT MAX(" & idColumn & ") FROM " & table & " WHERE " & nameColumn & " = @p0", name).Rows(0)(0))
+    Private Shared Function NewRow(ByVal table As String, ByVal nameColumn As String, ByVal name As String, Optional ByVal form As Integer = 0) As Integer
+        If form = 0 Then Return TestDb.NewId("INSERT INTO " & table & " (" & nameColumn & ") VALUES (@p0)", name)
+        Return TestDb.NewId("INSERT INTO " & table & " (" & nameColumn & ", Form) VALUES (@p0, @p1)", name, form)
     End Function
 
     Private Shared Function Unique(ByVal prefix As String) As String
@@ -85,7 +81,7 @@ Public Class PluginTests
     <Fact>
     Public Sub MissedCallIsReplayedWithTheRecordAndDeleted()
         Dim name As String = Unique("missed")
-        Dim clientID As Integer = NewRow("clients", "ClientID", "Name", name)
+        Dim clientID As Integer = NewRow("clients", "Name", name)
         TestDb.Query("INSERT INTO plugincalls (PluginType, ID, LastDate) VALUES (1, @p0, NOW() - INTERVAL 1 MINUTE)", clientID)
         Dim plugins As clsPlugin = Load(TestDb.Login(), True)
         plugins.DoPluginMisses()
@@ -100,19 +96,19 @@ Public Class PluginTests
         Dim name As String = Unique("hosted")
         Dim ids As New Dictionary(Of IDDataTypes, Integer)
         For Each row As String() In New String()() {
-                New String() {"typeClient", "clients", "ClientID", "Name"}, New String() {"typeComputer", "computers", "ComputerID", "Name"},
-                New String() {"typeContact", "contacts", "ContactID", "LastName"}, New String() {"typeCustomCommand", "customcommands", "ID", "Name"},
-                New String() {"typeGroup", "mastergroups", "GroupID", "Name"}, New String() {"typeLocation", "locations", "LocationID", "Name"},
-                New String() {"typeSchedule", "schedules", "ScheduleID", "Name"}, New String() {"typeScript", "scripts", "ScriptID", "Name"},
-                New String() {"typeSensorCheck", "sensorchecks", "SensID", "Name"}, New String() {"typeSupplierOrderTemplate", "templates", "TemplateID", "Name"},
-                New String() {"typeTicket", "tickets", "TicketID", "Subject"}, New String() {"typeToolboxApplication", "availableapps", "AppID", "Name"},
-                New String() {"typeUser", "users", "UserID", "Name"}}
-            ids([Enum].Parse(GetType(IDDataTypes), row(0))) = NewRow(row(1), row(2), row(3), name)
+                New String() {"typeClient", "clients", "Name"}, New String() {"typeComputer", "computers", "Name"},
+                New String() {"typeContact", "contacts", "LastName"}, New String() {"typeCustomCommand", "customcommands", "Name"},
+                New String() {"typeGroup", "mastergroups", "Name"}, New String() {"typeLocation", "locations", "Name"},
+                New String() {"typeSchedule", "schedules", "Name"}, New String() {"typeScript", "scripts", "Name"},
+                New String() {"typeSensorCheck", "sensorchecks", "Name"}, New String() {"typeSupplierOrderTemplate", "templates", "Name"},
+                New String() {"typeTicket", "tickets", "Subject"}, New String() {"typeToolboxApplication", "availableapps", "Name"},
+                New String() {"typeUser", "users", "Name"}}
+            ids([Enum].Parse(GetType(IDDataTypes), row(0))) = NewRow(row(1), row(2), name)
         Next
         For form As Integer = 1 To 6
-            ids(IDDataTypes.typeCultureClient + form - 1) = NewRow("extrafield", "ID", "Name", name, form)
+            ids(IDDataTypes.typeCultureClient + form - 1) = NewRow("extrafield", "Name", name, form)
         Next
-        Dim deviceID As Integer = NewRow("networkdevices", "DeviceID", "Name", name)
+        Dim deviceID As Integer = NewRow("networkdevices", "Name", name)
         Dim plugins As clsPlugin = Load(TestDb.Login(), True)
         plugins.Initialize()
         Dim host As IControlCenter = Sample(plugins).Host
@@ -168,7 +164,7 @@ Public Class PluginTests
     <Fact>
     Public Sub HostProgramLogsInBothWays()
         Dim name As String = Unique("hostprogram")
-        NewRow("clients", "ClientID", "Name", name)
+        NewRow("clients", "Name", name)
         Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HostProgram.exe") & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using run As Process = Process.Start(start)
@@ -184,7 +180,7 @@ Public Class PluginTests
     <Fact>
     Public Sub NewPluginsAreTheOnesTicketItemsNotify()
         Dim api As clsAPI = TestDb.Login()
-        Dim ticketID As Integer = NewRow("tickets", "TicketID", "Subject", Unique("notice"))
+        Dim ticketID As Integer = NewRow("tickets", "Subject", Unique("notice"))
         Dim plugin As Object = Sample(Load(api, True))
         api.Ticket.CreateItem(ticketID, clsTicket.TicketType.CommentAdded, "noticed", "", 0, 0, 0)
         Dim notice As Object() = plugin.LastCall("UpdateTicket")
@@ -203,7 +199,7 @@ Public Class PluginTests
     <Fact>
     Public Sub HostGetUserReadsTheUsersRow()
         Dim name As String = Unique("user")
-        Dim userID As Integer = NewRow("users", "UserID", "Name", name)
+        Dim userID As Integer = NewRow("users", "Name", name)
         TestDb.Query("UPDATE users SET Email = 'u@example.org', Manager = 1 WHERE UserID = @p0", userID)
         Dim plugins As clsPlugin = Load(TestDb.Login(), True)
         plugins.Initialize()

@@ -43,6 +43,11 @@ Public Module TestDb
         Return CInt(Query(sql & "; SELECT LAST_INSERT_ID()", args).Rows(0)(0))
     End Function
 
+    ''' <summary>The first row that the SQL answers.</summary>
+    Public Function Row(ByVal sql As String, ParamArray args() As Object) As DataRow
+        Return Query(sql, args).Rows(0)
+    End Function
+
     Public Function ConnectionString() As String
         Return "Server=" & Setting("SERVER") & ";Port=" & Setting("PORT") & ";Database=" & Setting("NAME") & ";User Id=" & Setting("USER") & ";Password=" & Setting("PASSWORD") & ";Pooling=False;Convert Zero Datetime=True"
     End Function

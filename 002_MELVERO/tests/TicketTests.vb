@@ -2,12 +2,8 @@ Imports System.IO
 
 Public Class TicketTests
 
-    Private Shared Function Row(ByVal sql As String, ParamArray args() As Object) As DataRow
-        Return TestDb.Query(sql, args).Rows(0)
-    End Function
-
     Private Shared Function NewClient(ByVal name As String) As Integer
-        Return CInt(Row("INSERT INTO clients (Name, Company) VALUES (@p0, @p0); SELECT LAST_INSERT_ID()", name)(0))
+        Return TestDb.NewId("INSERT INTO clients (Name, Company) VALUES (@p0, @p0)", name)
     End Function
 
     ''' <summary>A status, priority and data type row numbered after the ticket, so no other test has it.</summary>

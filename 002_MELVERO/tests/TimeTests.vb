@@ -6,10 +6,6 @@ Public Class TimeTests
         Return Guid.NewGuid.ToString("N").Substring(0, 10)
     End Function
 
-    Private Shared Function Row(ByVal sql As String, ParamArray args() As Object) As DataRow
-        Return TestDb.Query(sql, args).Rows(0)
-    End Function
-
     Private Shared Function Texts(ByVal sql As String, ParamArray args() As Object) As String()
         Return Array.ConvertAll(Row(sql, args).ItemArray, Function(c) c.ToString)
     End Function

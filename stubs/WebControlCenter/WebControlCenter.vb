@@ -54,7 +54,7 @@ Namespace WebControlCenterStandIn
         End Function
 
         Private Function Table(ByVal UserName As String, ByVal Password As String, ByVal SQL As String, ByVal Culture As String) As DataTable
-            Return MySqlHelper.ExecuteDataset(Connection(UserName, Password, Culture), Decode(SQL)).Tables(0)
+            Return ExecuteDataTable(UserName, Password, SQL, Culture).Tables(0)
         End Function
 
         <WebMethod(EnableSession:=True)> _
