@@ -175,27 +175,17 @@ Public Class clsMobileDevice
                 permissionRequested = GroupPermissionSendControlCommands
             Case 307
                 permissionRequested = GroupPermissionSendInventoryCommands
-            Case 308
-            Case 309
-            Case 310
-            Case 311
-            Case 312
-            Case 313
-            Case 314
-            Case 315
+            Case 308, 309, 310, 311, 312, 313, 314, 315
                 permissionRequested = GroupPermissionEditInformation
             Case 316
                 permissionRequested = GroupPermissionSendControlCommands
-            Case 317
-            Case 318
+            Case 317, 318
                 permissionRequested = GroupPermissionEditSendWipeCommand
         End Select
 
-        ' Every Case that sets nothing, and any unlisted command, leaves the value at -1, which
-        ' has all bits set, so only a policy of -1 passes. Visual Basic Case branches do not fall
-        ' through, so 308 to 314 and 317 take nothing from the branch below them. Example: policy
-        ' 12 (4 + 8) with command 302 gives 12 And 8 = 8, allowed; with 304 it gives 12 And 16 =
-        ' 0, refused.
+        ' Any unlisted command leaves the value at -1, which has all bits set, so only a policy
+        ' of -1 passes. Example: policy 12 (4 + 8) with command 302 gives 12 And 8 = 8, allowed;
+        ' with 304 it gives 12 And 16 = 0, refused.
         Return (permission And permissionRequested) = permissionRequested
 
     End Function

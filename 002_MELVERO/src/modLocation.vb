@@ -129,7 +129,7 @@ Module modLocation
     End Function
     Friend Function getPasswordsDS(ByVal LocationID As Integer, ByVal db As clsDB) As System.Data.DataSet
         Dim SQLText As String
-        SQLText = "select PasswordID, Title, UserName, URL, AES_DECRYPT(Password, SHA(' " & getClientID(LocationID, db) + 1 & "')) as 'Password', Notes, ExpireDate, Last_User, Last_Date, LocationID From Passwords where LocationID= " & LocationID
+        SQLText = "select PasswordID, Title, UserName, URL, CONVERT(AES_DECRYPT(Password, SHA(' " & getClientID(LocationID, db) + 1 & "')) USING UTF8) as 'Password', Notes, ExpireDate, Last_User, Last_Date, LocationID From Passwords where LocationID= " & LocationID
         Return db.ExecuteDataTable(SQLText)
     End Function
 	Friend Function getScheduledCommandsA(ByVal LocationID As Integer, ByVal db As clsDB) As System.Collections.ArrayList

@@ -26,7 +26,7 @@ Public Module modTicket
         Try
             If clientid = 0 And ComputerID > 0 Then
                 Try
-                    clientid = CInt(MySqlHelperExecuteScalar(sqlconn, "Select ClientID from Computers where ComputerID=" & ComputerID))
+                    clientid = CInt(MySqlHelperExecuteScalar(sqlconn, "Select ClientID from Computers where ComputerID=" & ComputerID, "0"))
                 Catch
                     clientid = 0
                 End Try
@@ -210,7 +210,7 @@ Public Module modTicket
             Try
                 If mType = 5 Then
                     ESQL(sqlconn, "Update Tickets Set UserID=" & UserID & ",Status=2,UpdateDate=Now() where TicketID=" & mTicketID)
-                    Dim tempBody As String = MySqlHelperExecuteScalar(sqlconn, "Select Data From TicketData Where DataType=1 and TicketID=" & mTicketID).ToString
+                    Dim tempBody As String = MySqlHelperExecuteScalar(sqlconn, "Select Data From TicketData Where DataType=1 and TicketID=" & mTicketID, "").ToString
                     If tempBody.IndexOf("Subject:") > -1 Then
                         tempBody = tempBody.Substring(0, tempBody.IndexOf("Subject:"))
                     End If
@@ -1170,9 +1170,9 @@ SkipNormal2:
         End Try
     End Function
 
-    Public Function MySqlHelperExecuteScalar(ByVal sqlconn As clsDB, ByVal sql As String) As String
+    Public Function MySqlHelperExecuteScalar(ByVal sqlconn As clsDB, ByVal sql As String, Optional ByVal NotFoundValue As String = "-9999") As String
         Try
-            Return sqlconn.GetValue(sql, "-9999")
+            Return sqlconn.GetValue(sql, NotFoundValue)
         Catch ex As Exception
             Return ""
         End Try

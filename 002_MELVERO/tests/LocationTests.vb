@@ -23,6 +23,6 @@ Public Class LocationTests
 
         api.Client.addPassword(client, id, "t", "u", "url", "secret", "")
         Assert.StartsWith("secret" & vbNullChar, api.Location.getPasswordsA(id)(0))
-        Assert.Equal("secret", Text.Encoding.UTF8.GetString(api.Location.getPasswordsDS(id).Tables(0).Rows(0)("Password")))
+        Assert.Equal("secret", api.Location.getPasswordsDS(id).Tables(0).Rows(0)("Password"))
     End Sub
 End Class

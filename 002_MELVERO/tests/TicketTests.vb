@@ -83,6 +83,9 @@ Public Class TicketTests
             TestDb.Query("DELETE FROM properties WHERE Name IN ('NewTicketNotification', 'SendReadingView')")
         End Try
         Assert.Contains("asked" & u, Row("SELECT Body FROM outgoingemails WHERE `To`=@p0", "n" & u & "@x.example.com")(0).ToString)
+        ' A ticket for a computer that does not exist has no client, and so level 1.
+        Dim lost As Integer = api.Ticket.Create(0, Integer.MaxValue, 0, "", "", "l" & u, clsTicket.TicketPriority.Normal, "")
+        Assert.Equal("0 1", Row("SELECT CONCAT(ClientID, ' ', Level) FROM tickets WHERE TicketID=@p0", lost)(0).ToString)
         ' Limit comes after order by; the default separator is quoted.
         api.Ticket.CreateItem(id, clsTicket.TicketType.CommentAdded, "later", "", 0, client, 0)
         Assert.Equal(1, api.Ticket.getTicketDataDS(id, 1).Tables(0).Rows.Count)
