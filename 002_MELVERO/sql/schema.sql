@@ -287,6 +287,8 @@ CREATE TABLE users (
   Last_User VARCHAR(255) NOT NULL DEFAULT ''
 );
 
+INSERT INTO users (Name) VALUES ('root');
+
 CREATE TABLE users_extend (
   UserID INT NOT NULL PRIMARY KEY,
   Status INT NOT NULL DEFAULT 0,

@@ -91,9 +91,7 @@ Public Class clsAPI
     ''' </summary>
     Public Function Login(ByVal MySQLConn As MySqlConnection) As Boolean
         m_objDB = New clsDB(MySQLConn)
-        ' An open connection is used as it is: Connector/NET has dropped the password from its
-        ' ConnectionString, so clsDB.Open could not reopen it.
-        If MySQLConn.State = ConnectionState.Open OrElse m_objDB.Open Then
+        If m_objDB.Open Then
             ' Lowercased so the key "user id" matches however it was typed. The stored user name
             ' ends up lowercased too, so "Server=db;User Id=Bob" gives "bob".
             Dim sConns As String = MySQLConn.ConnectionString.ToLower

@@ -20,6 +20,7 @@ Public Class clsDB
     Dim m_dbConn As MySqlConnection
     Dim m_dbConnRead As MySqlConnection
     Dim m_dbConnWrite As MySqlConnection
+    Dim m_dbConnCaller As MySqlConnection
 
     Public Shared WebDB As WebControlCenter.WebControlCenter = Nothing
 #Region "Variables"
@@ -43,9 +44,12 @@ Public Class clsDB
 
     ''' <summary>
     ''' The connection is stored as given. Open and Close dispose it, so this object takes it over.
+    ''' Open reopens through a clone of it, which keeps the password that an opened connection's
+    ''' ConnectionString drops.
     ''' </summary>
     Public Sub New(ByVal conn As MySqlConnection)
         ConnString = conn.ConnectionString
+        m_dbConnCaller = conn.Clone()
         m_dbConn = conn
         m_dbConnRead = conn
         InUse = False
@@ -117,7 +121,7 @@ Public Class clsDB
             Catch
             End Try
             m_dbConn = Nothing
-            m_dbConnRead = New MySqlConnection(ConnString)
+            m_dbConnRead = If(m_dbConnCaller Is Nothing, New MySqlConnection(ConnString), m_dbConnCaller.Clone())
             m_dbConnRead.Open()
             m_dbConn = m_dbConnRead
             ret = m_dbConn.Ping

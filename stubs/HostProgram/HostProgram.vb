@@ -15,15 +15,13 @@ Module modMain
         Dim host As New Host
         Dim failed As Integer = 0
 
-        ' Login(IControlCenter) runs as the web user and Login(IDatabaseAgent) as "root"; each needs
-        ' the users row that a control center's database holds for it.
+        ' Login(IControlCenter) runs as the web user, who needs a users row; Login(IDatabaseAgent)
+        ' runs as "root", whose row the schema ships.
         Using conn As New MySql.Data.MySqlClient.MySqlConnection(host.SQLConnection)
             conn.Open()
-            For Each user As String In New String() {objConfig.WebUserName, "root"}
-                Dim cmd As New MySql.Data.MySqlClient.MySqlCommand("INSERT INTO users (Name) SELECT @name FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM users WHERE Name = @name)", conn)
-                cmd.Parameters.AddWithValue("@name", user)
-                cmd.ExecuteNonQuery()
-            Next
+            Dim cmd As New MySql.Data.MySqlClient.MySqlCommand("INSERT INTO users (Name) SELECT @name FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM users WHERE Name = @name)", conn)
+            cmd.Parameters.AddWithValue("@name", objConfig.WebUserName)
+            cmd.ExecuteNonQuery()
         End Using
 
         Dim api As New clsAPI
