@@ -57,11 +57,12 @@ Public Class ClientTests
     Public Sub ComputerAndUserListsJoinWithTheSeparatorExpression()
         Dim n As String = Guid.NewGuid.ToString
         Dim id As Integer = NewClient(n)
-        Dim comp As Object = TestDb.Query("INSERT INTO computers (ClientID, LocationID, Name, Username) VALUES (@p0, 7, @p1, 'u'); SELECT LAST_INSERT_ID()", id, n).Rows(0)(0)
+        ' A location no test makes, so no other test finds this computer beside its own.
+        Dim comp As Object = TestDb.Query("INSERT INTO computers (ClientID, LocationID, Name, Username) VALUES (@p0, -7, @p1, 'u'); SELECT LAST_INSERT_ID()", id, n).Rows(0)(0)
         Dim user As Object = TestDb.Query("SELECT UserID FROM users WHERE Name = @p0", Setting("USER")).Rows(0)(0)
         Dim api As clsAPI = LoginWithRights(id)
         Try
-            Assert.Equal(n & vbNullChar & comp & vbNullChar & "u" & vbNullChar & "7", api.Client.getComputersA(id)(0))
+            Assert.Equal(n & vbNullChar & comp & vbNullChar & "u" & vbNullChar & "-7", api.Client.getComputersA(id)(0))
             Assert.True(api.User.getUsersA().Contains(Setting("USER") & vbNullChar & user))
         Finally
             NoRights()
