@@ -105,18 +105,22 @@ Friend Class clsAgenthost
 
     Public Sub ReadProperty(ByRef Prop As EvvaLin.Interfaces.EvvaLinProperty) Implements EvvaLin.Interfaces.IControlCenter.ReadProperty
         If Prop.Name = "" Then Exit Sub
-
+        Prop.Value = modTicket.Prop(Prop.Name, Prop.Value, objPlugin.objdbtmr)
     End Sub
 
     Public Sub WriteProperty(ByRef Prop As EvvaLin.Interfaces.EvvaLinProperty) Implements EvvaLin.Interfaces.IControlCenter.WriteProperty
         If Prop.Name = "" Then Exit Sub
+        Try
+            objPlugin.objdbtmr.Execute("Insert Into Properties (Name,Value) Values(@p0,@p1) On Duplicate Key update Value=VALUES(Value)", Prop.Name, Prop.Value)
+        Catch ex As Exception
 
+        End Try
     End Sub
 
     Public Sub ReadStat(ByRef Stat As EvvaLin.Interfaces.EvvaLinStat) Implements EvvaLin.Interfaces.IControlCenter.ReadStat
         If Stat.ComputerID < 1 Or Stat.Name = "" Then Exit Sub
         Try
-
+            Stat.Count = CInt(objPlugin.objdbtmr.GetValue("Select Count From ScriptStats Where ComputerID=@p0 and Name=@p1", CStr(Stat.Count), Stat.ComputerID, Stat.Name))
         Catch e As Exception
 
         End Try
@@ -260,7 +264,11 @@ Friend Class clsAgenthost
     End Function
 
     Public Sub QueueScript(ByVal ID As Integer, ByVal DataType As EvvaLin.Interfaces.IDDataTypes, ByVal ScriptID As Integer, ByVal Parameters As String, ByVal RunTime As Date, ByVal repeat As Boolean) Implements EvvaLin.Interfaces.IControlCenter.QueueScript
+        Try
+            modScript.RunScript(objPlugin.objdbtmr, ScriptID, RunTime, If(DataType = IDDataTypes.typeComputer, ID, 0), If(DataType = IDDataTypes.typeLocation, ID, 0), If(DataType = IDDataTypes.typeClient, ID, 0), If(DataType = IDDataTypes.typeGroup, ID, 0), False, Parameters, repeat)
+        Catch e As Exception
 
+        End Try
     End Sub
 
     Public Function SetClient(ByVal CI As EvvaLin.Interfaces.ClientInfo) As Boolean Implements EvvaLin.Interfaces.IControlCenter.SetClient
@@ -293,6 +301,7 @@ Friend Class clsAgenthost
 
             Try
                 For Each myPlugin As EvvaLin.Interfaces.IClient In objPlugin.ClientPlugin
+                    myPlugin.UpdateClient(objPlugin.GetClientInfo(CI.ClientID))
                 Next myPlugin
             Catch e As Exception
 
@@ -336,6 +345,7 @@ Friend Class clsAgenthost
 
             Try
                 For Each myPlugin As EvvaLin.Interfaces.IContact In objPlugin.ContactPlugin
+                    myPlugin.UpdateContact(objPlugin.GetContactInfo(ci.ContactID))
                 Next myPlugin
             Catch e As Exception
 

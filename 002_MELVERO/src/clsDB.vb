@@ -253,6 +253,58 @@ Public Class clsDB
         Return ret
     End Function
 
+    ''' <summary>
+    ''' Runs SQL that takes its values as parameters, @p0, @p1, ... in order, and answers the rows
+    ''' changed. The web service takes SQL text only, so there the values are quoted into it.
+    ''' </summary>
+    Friend Function Execute(ByVal SQL As String, ByVal ParamArray Values() As Object) As Integer
+        If HTTPConnect Then Return Execute(Inline(SQL, Values))
+        If CheckDB() Then Return 0
+        Try
+            Return MySqlHelper.ExecuteNonQuery(m_dbConn, SQL, Parameters(Values))
+        Catch ex As Exception
+            LogDBEvents("DB Execute", ex, SQL)
+            Return 0
+        Finally
+            POSTSQL(SQL)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' GetValue for SQL that takes its values as parameters, as Execute above does.
+    ''' </summary>
+    Friend Function GetValue(ByVal sql As String, ByVal NotFoundValue As String, ByVal ParamArray Values() As Object) As String
+        If HTTPConnect Then Return GetValue(Inline(sql, Values), NotFoundValue)
+        If CheckDB() Then Return Nothing
+        Try
+            Dim ret As Object = MySqlHelper.ExecuteScalar(m_dbConn, sql, Parameters(Values))
+            If TypeOf ret Is DBNull Or ret Is Nothing Then Return NotFoundValue
+            Return ret.ToString
+        Catch ex As Exception
+            LogDBEvents("DB GetValue", ex, sql)
+            Return NotFoundValue
+        Finally
+            POSTSQL(sql)
+        End Try
+    End Function
+
+    Private Shared Function Parameters(ByVal Values() As Object) As MySqlParameter()
+        Dim list(Values.Length - 1) As MySqlParameter
+        For i As Integer = 0 To Values.Length - 1
+            list(i) = New MySqlParameter("@p" & i, Values(i))
+        Next
+        Return list
+    End Function
+
+    Private Shared Function Inline(ByVal SQL As String, ByVal Values() As Object) As String
+        Return Text.RegularExpressions.Regex.Replace(SQL, "@p(\d+)",
+            Function(m As Text.RegularExpressions.Match)
+                Dim value As Object = Values(CInt(m.Groups(1).Value))
+                If TypeOf value Is String Then Return modDBHelper.CheckString(CStr(value), " ")
+                Return CStr(value)
+            End Function)
+    End Function
+
     Friend Function ExecuteL(ByVal sql As String) As Integer
         If HTTPConnect Then
             Try

@@ -50,8 +50,9 @@ Module modScript
     ''' <param name="GroupID">The ComputerGroupID to schedule run on (this will be ignored if set with a ComputerID or LocationID or ClientID)</param>
     ''' <param name="HighPriority">Should the script be high priority</param>
     ''' <param name="Parameters">The Parameters to add to the script</param>
+    ''' <param name="Repeat">Whether the run repeats (the Repeat column); not for high priority runs</param>
     ''' <returns>True if script is added</returns>
-    Public Function RunScript(ByVal db As clsDB, ByVal ScriptID As Integer, ByVal TimeToRun As DateTime, Optional ByVal ComputerID As Integer = 0, Optional ByVal LocationID As Integer = 0, Optional ByVal ClientID As Integer = 0, Optional ByVal GroupID As Integer = 0, Optional ByVal HighPriority As Boolean = False, Optional ByVal Parameters As String = "") As Boolean
+    Public Function RunScript(ByVal db As clsDB, ByVal ScriptID As Integer, ByVal TimeToRun As DateTime, Optional ByVal ComputerID As Integer = 0, Optional ByVal LocationID As Integer = 0, Optional ByVal ClientID As Integer = 0, Optional ByVal GroupID As Integer = 0, Optional ByVal HighPriority As Boolean = False, Optional ByVal Parameters As String = "", Optional ByVal Repeat As Boolean = False) As Boolean
         Dim RetVal As Boolean = False
         Dim MasterSql As String
         Dim SqlText As String
@@ -66,7 +67,7 @@ Module modScript
             If HighPriority Then
                 SqlText = MasterSql & "Values(" & ComputerID & "," & LocationID & "," & ClientID & "," & GroupID & "," & ScriptID & ",'" & Now.ToString("yyyy-MM-dd HH:mm:ss") & "',0,0,'" & MySqlHelper.EscapeString(If(Parameters, "")) & "',10)"
             Else
-                SqlText = MasterSql & "Values(" & ComputerID & "," & LocationID & "," & ClientID & "," & GroupID & "," & ScriptID & ",'" & TimeToRun.ToString("yyyy-MM-dd HH:mm:ss") & "',0,0,'" & MySqlHelper.EscapeString(If(Parameters, "")) & "',6)"
+                SqlText = MasterSql & "Values(" & ComputerID & "," & LocationID & "," & ClientID & "," & GroupID & "," & ScriptID & ",'" & TimeToRun.ToString("yyyy-MM-dd HH:mm:ss") & "',0," & If(Repeat, 1, 0) & ",'" & MySqlHelper.EscapeString(If(Parameters, "")) & "',6)"
             End If
             db.Execute(SqlText)
             RetVal = True

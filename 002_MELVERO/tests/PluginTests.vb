@@ -133,6 +133,9 @@ Public Class PluginTests
         Assert.Equal("Set city", TestDb.Query("SELECT City FROM clients WHERE ClientID = @p0", clientID).Rows(0)(0))
         Assert.Equal("Set city", TestDb.Query("SELECT City FROM contacts WHERE ContactID = @p0", contact.ContactID).Rows(0)(0))
         Assert.Equal(name & " set", TestDb.Query("SELECT Subject FROM tickets WHERE TicketID = @p0", ticket.TicketID).Rows(0)(0))
+        ' The client and contact plugins are told of the records set through the host.
+        Assert.Equal("Set city", CType(Sample(plugins).LastCall("UpdateClient")(1), ClientInfo).City)
+        Assert.Equal("Set city", CType(Sample(plugins).LastCall("UpdateContact")(1), ContactInfo).City)
 
         host.WriteState(New EvvaLinState With {.ComputerID = computerID, .ScriptID = 3, .Name = "Step", .Value = "done"})
         Dim state As New EvvaLinState With {.ComputerID = computerID, .ScriptID = 3, .Name = "Step"}
@@ -140,6 +143,17 @@ Public Class PluginTests
         Assert.Equal("done", state.Value)
         host.WriteStat(New EvvaLinStat With {.ComputerID = computerID, .Name = "Runs", .Count = 4})
         Assert.Equal(4, TestDb.Query("SELECT Count FROM scriptstats WHERE ComputerID = @p0 AND Name = 'Runs'", computerID).Rows(0)(0))
+        Dim stat As New EvvaLinStat With {.ComputerID = computerID, .Name = "Runs"}
+        host.ReadStat(stat)
+        Assert.Equal(4, stat.Count)
+        host.WriteProperty(New EvvaLinProperty With {.Name = name, .Value = "first"})
+        host.WriteProperty(New EvvaLinProperty With {.Name = name, .Value = "it's"})
+        Dim prop As New EvvaLinProperty With {.Name = name}
+        host.ReadProperty(prop)
+        Assert.Equal("it's", prop.Value)
+        Dim scriptID As Integer = NewRow("lt_scripts", "ScriptName", name)
+        host.QueueScript(ids(IDDataTypes.typeLocation), IDDataTypes.typeLocation, scriptID, "a=b", #2030-01-02 03:04:05#, True)
+        Assert.Equal("0 1 2030-01-02 03:04:05 1 a=b", TestDb.Query("SELECT CONCAT_WS(' ', ComputerID, LocationID = @p0, NextRun, `Repeat`, Parameters) FROM scheduledscripts WHERE ScriptID = @p1", ids(IDDataTypes.typeLocation), scriptID).Rows(0)(0))
         host.WriteExtraData(clientID, New EvvaLinExtraData With {.ID = ids(IDDataTypes.typeCultureClient), .Value = "extra"})
         Dim extra As New EvvaLinExtraData With {.ID = ids(IDDataTypes.typeCultureClient)}
         host.ReadExtraData(clientID, extra)

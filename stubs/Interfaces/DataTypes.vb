@@ -28,6 +28,7 @@ End Enum
 
 Public Structure EvvaLinProperty
     Public Name As String
+    Public Value As String
 End Structure
 
 Public Structure EvvaLinStat
