@@ -297,7 +297,7 @@ Friend Class clsAgenthost
             If CI.Comment IsNot Nothing Then SQL &= "Comment=" & CheckString(CI.Comment, " ")
 
             SQL = SQL.TrimEnd(","c) & " Where ClientID=" & CI.ClientID
-            objPlugin.objdbtmr.Execute(SQL)
+            If objPlugin.objdbtmr.Execute(SQL) < 1 Then Return False
 
             Try
                 For Each myPlugin As EvvaLin.Interfaces.IClient In objPlugin.ClientPlugin
@@ -307,7 +307,7 @@ Friend Class clsAgenthost
 
             End Try
         Catch e As Exception
-
+            Return False
         End Try
 
         Return True
@@ -341,7 +341,7 @@ Friend Class clsAgenthost
             If ci.NetBiosName IsNot Nothing Then SQL &= "netbiosname=" & CheckString(ci.NetBiosName, " ")
 
             SQL = SQL.TrimEnd(","c) & " WHERE ContactID=" & ci.ContactID
-            objPlugin.objdbtmr.Execute(SQL)
+            If objPlugin.objdbtmr.Execute(SQL) < 1 Then Return False
 
             Try
                 For Each myPlugin As EvvaLin.Interfaces.IContact In objPlugin.ContactPlugin
@@ -375,9 +375,7 @@ Friend Class clsAgenthost
 
 
         SQL = SQL.TrimEnd(","c) & " where TicketID=" & Ticket.TicketID
-        objPlugin.objdbtmr.Execute(SQL)
-
-        Return False
+        Return objPlugin.objdbtmr.Execute(SQL) > 0
     End Function
 
     Public Function SetLocation(ByVal Location As EvvaLin.Interfaces.LocationInfo) As Boolean Implements EvvaLin.Interfaces.IControlCenter.SetLocation

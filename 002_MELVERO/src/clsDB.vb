@@ -29,6 +29,7 @@ Public Class clsDB
     Public SQLString As String
 
     Dim InUse As Boolean = False
+    ReadOnly InUseLock As New Object
     Dim Start As Date
 
     Public SlaveMode As Boolean = False
@@ -612,10 +613,8 @@ Public Class clsDB
     Public Function ExecuteDataRow(ByVal SQL As String) As DataRow
         Dim ds As DataSet = ExecuteDataTable(SQL)
         If Not ds Is Nothing AndAlso ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
-            InUse = False
             Return ds.Tables(0).Rows(0)
         Else
-            InUse = False
             Return Nothing
         End If
     End Function
@@ -645,9 +644,10 @@ Public Class clsDB
 
         Catch ex As Exception
             ' After any failure the reservation is released, CheckDB reopens the connection if
-            ' Ping fails, and the query is retried once. A second failure returns Nothing.
+            ' Ping fails, and the query is retried once. A second failure, or a connection that
+            ' CheckDB does not hand back, returns Nothing.
             POSTSQL(SQL)
-            CheckDB()
+            If CheckDB() Then Return Nothing
             Try
                 ds1 = MySqlHelper.ExecuteDataset(m_dbConn, SQL)
             Catch ex1 As Exception
@@ -772,15 +772,18 @@ Public Class clsDB
     Private Function CheckDB() As Boolean
         Dim ret As Boolean
         Try
-            For i As Integer = 1 To 200
-                If InUse = False Then Exit For
-                Threading.Thread.Sleep(150)
-            Next
-            If InUse = True Then
-                Return True
-            Else
-                InUse = True
-            End If
+            ' One caller at a time waits, tests and sets, so two callers never both find it free.
+            SyncLock InUseLock
+                For i As Integer = 1 To 200
+                    If InUse = False Then Exit For
+                    Threading.Thread.Sleep(150)
+                Next
+                If InUse = True Then
+                    Return True
+                Else
+                    InUse = True
+                End If
+            End SyncLock
             If Not m_dbConn Is Nothing Then
                 ' A connection that answers Ping but reports Closed, or that fails Ping, is
                 ' rebuilt through Open. The result is inverted because Open returns True on

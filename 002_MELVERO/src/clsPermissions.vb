@@ -404,8 +404,8 @@ Public Class clsPermissions
     Public Property GetAccessGroups As String
         Get
             ' Children is joined with no separator, so it must end with a comma to keep the IDs
-            ' apart.
-            Return Children & Groups.TrimEnd(",")
+            ' apart. Root and an unknown user have no Groups, which reads as none.
+            Return Children & If(Groups, "").TrimEnd(",")
         End Get
         Set(ByVal str As String)
             AccessGroups = str
@@ -497,7 +497,8 @@ Public Class clsPermissions
             End If
 
         Catch
-            Return ""
+            ' An unknown user has no lists, and reaches no rows.
+            Return " " & PreFix & " FALSE "
         End Try
     End Function
 End Class

@@ -43,37 +43,57 @@ Public Class clsPlugin
 #End Region
 
     ''' <summary>
-    ''' Every plugin gets the same PluginHost. One Try covers all five loops, so the first exception
-    ''' silently leaves every later plugin uninitialized. An object that sits in several lists
+    ''' Every plugin gets the same PluginHost. A plugin whose Initialize throws is logged and passed
+    ''' over, and the others are still initialized. An object that sits in several lists
     ''' receives Initialize once per list.
     ''' </summary>
     Public Sub Initialize()
 		Try
 			For Each p As EvvaLin.Interfaces.IAlert In AlertPlugin.Values
-                p.Initialize(PluginHost)
+                Try
+                    p.Initialize(PluginHost)
+                Catch ex As Exception
+                    LogEvent("Plugin Initialize Error: " + ex.Message)
+                End Try
 			Next
 
 			For Each p As EvvaLin.Interfaces.ISync In SyncPlugin
-                p.Initialize(PluginHost)
+                Try
+                    p.Initialize(PluginHost)
+                Catch ex As Exception
+                    LogEvent("Plugin Initialize Error: " + ex.Message)
+                End Try
 			Next
 
 			For Each p As EvvaLin.Interfaces.IClient In ClientPlugin
-                p.Initialize(PluginHost)
+                Try
+                    p.Initialize(PluginHost)
+                Catch ex As Exception
+                    LogEvent("Plugin Initialize Error: " + ex.Message)
+                End Try
 			Next
 
 			For Each p As EvvaLin.Interfaces.IContact In ContactPlugin
-                p.Initialize(PluginHost)
+                Try
+                    p.Initialize(PluginHost)
+                Catch ex As Exception
+                    LogEvent("Plugin Initialize Error: " + ex.Message)
+                End Try
 			Next
 
 			For Each p As EvvaLin.Interfaces.ITicket In TicketPlugin
-                p.Initialize(PluginHost)
+                Try
+                    p.Initialize(PluginHost)
+                Catch ex As Exception
+                    LogEvent("Plugin Initialize Error: " + ex.Message)
+                End Try
 			Next
 		Catch ex As Exception
 		End Try
 	End Sub
 
     ''' <summary>
-    ''' The order differs from Initialize: alert, client, sync, contact, ticket. As there, the first
+    ''' The order differs from Initialize: alert, client, sync, contact, ticket. Here the first
     ''' exception ends the whole sequence without logging.
     ''' </summary>
     Public Sub DecommissionPlugins()

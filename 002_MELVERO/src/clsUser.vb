@@ -77,7 +77,7 @@ Imports System.Collections
         m_UserInfo = f
     End Sub
     Public Function getUserPermissions(ByVal UserID As Integer, ByVal Table As String) As String
-        Return G_Perm.ClientWhere("AND", False, Table, False, "")
+        Return New clsPermissions(getUserName(UserID), m_objDB).ClientWhere("AND", False, Table, False, "")
     End Function
     Public Function getUserName(ByVal UserID As Integer) As String
         Dim sql As String = "select `Name` from users where `UserID`= " & CStr(UserID)

@@ -67,6 +67,7 @@ Module modTimeSlip
             SQL &= "`Done`=" & .Done & ","
             SQL &= "`Date`=" & db.TimeFormat(.Date) & ","
             SQL &= "`Description`=" & CheckString(.Description, ",")
+            SQL &= "`Billed`=" & .Billed & ","
             SQL &= "`Category`=" & .Category
             SQL &= " where `TimeSlipID`=" & .TimeSlipID
         End With

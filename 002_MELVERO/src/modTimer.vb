@@ -110,7 +110,7 @@ Module modTimer
     ''' <param name="SendResponse">Sends a Response.</param>
     Friend Function Finish(ByVal TimerID As Integer, ByVal UserID As Integer, ByVal TimeCategory As clsTimeSlip.TimeSlipCategory, ByVal Minutes As Integer, ByVal TimerDate As String, ByVal Running As Integer, ByVal Notes As String, ByVal db As clsDB, Optional ByVal SendResponse As Boolean = False, Optional ByVal FinishTicket As Boolean = False, Optional ByVal signature() As Byte = Nothing) As Integer
         Dim ticketInfo As DataSet = db.ExecuteDataTable("select tickets.ticketid, tickets.clientid, timerstart from timers join tickets on timers.ticketid=tickets.ticketid where timers.timerid=" & TimerID)
-        If ticketInfo IsNot Nothing AndAlso ticketInfo.Tables.Count > 0 Then
+        If ticketInfo IsNot Nothing AndAlso ticketInfo.Tables.Count > 0 AndAlso ticketInfo.Tables(0).Rows.Count > 0 Then
             Dim ticket As DataRow = ticketInfo.Tables(0).Rows(0)
 
             Dim minutesTotal As Integer = Minutes

@@ -26,10 +26,19 @@ Public Class PermissionsTests
         Assert.False(perm.ComputerAccess(clsPermissions.ComputerPermissions.Install, computerId))
         Assert.True(perm.GroupAccess(clsPermissions.ComputerPermissions.AllowVNC, groupId))
         Assert.Contains("UserSec Where UserID=" & perm.UserID, perm.ClientWhere("AND"))
+        Assert.Equal(perm.ClientWhere("AND", False, "Clients"), api.User.getUserPermissions(perm.UserID, "Clients"))
 
         perm.GetAccessGroups = "0"
         Assert.Equal("0", perm.AccessGroups)
         TestDb.Query("DELETE FROM mastergroups WHERE Name LIKE @p0", name)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownUserReachesNoClient()
+        Dim api As clsAPI = TestDb.Login()
+        TestDb.NewId("INSERT INTO clients (Name) VALUES (@p0)", "unknown" & Guid.NewGuid.ToString("N"))
+        Dim nobody As New clsPermissions("nobody" & Guid.NewGuid.ToString("N"), api.SQL)
+        Assert.Empty(api.SQL.ExecuteDataTable("SELECT ClientID FROM clients WHERE TRUE" & nobody.ClientWhere("AND", False, "Clients")).Tables(0).Rows)
     End Sub
 
     <Fact>
@@ -40,6 +49,7 @@ Public Class PermissionsTests
         Assert.True(root.SystemAccess(clsPermissions.UserPermissions.SuperAdmin))
         Assert.True(root.ClientAccess(clsPermissions.ClientPermissions.PasswordDel, 12345))
         Assert.Equal("", root.ClientWhere("AND"))
+        Assert.Equal("", root.GetAccessGroups)
         Dim groups As DataSet = api.SQL.ExecuteDataTable("Select GroupID From MasterGroups Where GroupID in (" & root.AccessGroups.Trim(","c) & ")")
         Assert.Contains(groups.Tables(0).Rows.Cast(Of DataRow), Function(r) CInt(r(0)) = groupId)
         TestDb.Query("DELETE FROM mastergroups WHERE GroupID = @p0", groupId)

@@ -129,7 +129,8 @@ Public Class PluginTests
         Dim ticket As TicketInfo = host.GetTicket(ids(IDDataTypes.typeTicket)) : ticket.Subject = name & " set"
         Assert.True(host.SetClient(client))
         Assert.True(host.SetContact(contact))
-        host.SetTicket(ticket)
+        Assert.True(host.SetTicket(ticket))
+        Assert.False(host.SetClient(New ClientInfo With {.ClientID = clientID, .ExternalID = -9999, .SupportMins = -9999, .Flags = -9999}))
         Assert.Equal("Set city", TestDb.Query("SELECT City FROM clients WHERE ClientID = @p0", clientID).Rows(0)(0))
         Assert.Equal("Set city", TestDb.Query("SELECT City FROM contacts WHERE ContactID = @p0", contact.ContactID).Rows(0)(0))
         Assert.Equal(name & " set", TestDb.Query("SELECT Subject FROM tickets WHERE TicketID = @p0", ticket.TicketID).Rows(0)(0))
@@ -201,6 +202,24 @@ Public Class PluginTests
         Assert.Equal(ticketID, CType(notice(1), TicketInfo).TicketID)
         Assert.Equal(CInt(clsTicket.TicketType.CommentAdded), notice(2))
         Assert.Equal("noticed", notice(3))
+    End Sub
+
+    Private Class FailingSync
+        Implements ISync
+        Public Sub Initialize(ByVal Host As IControlCenter) Implements ISync.Initialize
+            Throw New InvalidOperationException("failing plugin")
+        End Sub
+        Public Sub Decommision() Implements ISync.Decommision
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub APluginThatFailsToInitializeLeavesTheOthersInitialized()
+        Dim plugins As clsPlugin = Load(TestDb.Login(), True)
+        CType(Loaded(plugins, "SyncPlugin"), ArrayList).Insert(0, New FailingSync)
+        plugins.Initialize()
+        Assert.NotNull(Sample(plugins).LastCall("ISync.Initialize"))
+        Assert.NotNull(Sample(plugins).LastCall("ITicket.Initialize"))
     End Sub
 
     <Fact>

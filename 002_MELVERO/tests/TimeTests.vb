@@ -23,8 +23,9 @@ Public Class TimeTests
         Assert.Equal({"d" & u, "7"}, {loaded.Description, loaded.Category})
         Assert.Equal(#2022-05-06 07:08:09#, loaded.Date)
         loaded.Minutes = 45
+        loaded.Billed = 1
         Assert.Equal(1, api.TimeSlip.Save(loaded))
-        Assert.Equal(45, CInt(Row("SELECT Mins FROM timeslips WHERE TimeSlipID=@p0", id)(0)))
+        Assert.Equal({"45", "1"}, Texts("SELECT Mins, Billed FROM timeslips WHERE TimeSlipID=@p0", id))
 
         Dim cat As Integer = CInt(Row("INSERT INTO timecategory (Name, Extra1, Extra2) VALUES (@p0, 'x', 'y'); SELECT LAST_INSERT_ID()", "c" & u)(0))
         Assert.Contains("c" & u & "|" & cat & "|x|y", api.TimeSlip.getTimeCategoriesA("'|'").ToArray)
@@ -61,6 +62,8 @@ Public Class TimeTests
         Dim s As DataRow = Row("SELECT Mins, Category, Date, ClientID FROM timeslips WHERE TicketID=@p0", ticket)
         Assert.Equal({"40", "7", client.ToString}, {s(0).ToString, s(1).ToString, s(3).ToString})
         Assert.Equal(#2020-01-01 11:00:00#, CDate(s(2)))
+
+        Assert.Equal(0, api.Timer.Finish(id, me_, clsTimeSlip.TimeSlipCategory.Internal, 40, "2020-01-01 11:00:00", 0, "again"))
 
         Dim id2 As Integer = api.Timer.Create(me_, Now, Now, 0, 0, ticket, "")
         Assert.Equal(1, api.Timer.Delete(id2))
