@@ -147,6 +147,7 @@ Public Class clsAPI
     End Sub
 
     Public Sub Dispose()
+        If m_objDB IsNot Nothing Then m_objDB.Close()
         MyBase.Finalize()
     End Sub
 

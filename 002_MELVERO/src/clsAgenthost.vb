@@ -183,7 +183,7 @@ Friend Class clsAgenthost
         Try
             Return objPlugin.objdbtmr.ExecuteL("Insert Into commands (ComputerID, Command, Parameters, FastTalk) values ('" & ComputerID & "', '" & CmdID & "', '" & CheckString(Parameters, "") & "','0')")
         Catch e As Exception
-
+            Return -9999
         End Try
     End Function
 
@@ -451,7 +451,7 @@ Friend Class clsAgenthost
                     Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=6 and Name" & cil & CheckString(Name, ";"), "-9999"))
             End Select
         Catch e As Exception
-
+            Return -9999
         End Try
     End Function
 

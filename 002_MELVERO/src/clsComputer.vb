@@ -124,7 +124,7 @@ Imports System
     End Function
 
     Public Function isInFastTalk(ByVal ComputerID As Integer) As Boolean
-        Dim inFastTalk = CInt(m_objDB.GetValue("Select CONVERT((`FLAGS` & 1) USING UTF8) from computers where computerid = " & ComputerID, "-9999"))
+        Dim inFastTalk = CInt(m_objDB.GetValue("Select CONVERT((`FLAGS` & 1) USING UTF8) from computers where computerid = " & ComputerID, "0"))
 
         Return inFastTalk <> 0
 

@@ -99,8 +99,8 @@ Public Class clsDB
 
     ''' <summary>
     ''' Always True in web mode. Otherwise the old connections are closed and disposed, and a new
-    ''' one is opened. It returns the Ping result, or False on a MySqlException, while other
-    ''' exceptions propagate.
+    ''' one is opened. It returns the Ping result, or False on a MySqlException, whose message goes
+    ''' to ErrorString, while other exceptions propagate.
     ''' </summary>
     Public Function Open() As Boolean
         If HTTPConnect Then Return True
@@ -127,6 +127,7 @@ Public Class clsDB
             m_dbConn = m_dbConnRead
             ret = m_dbConn.Ping
         Catch mEx As MySqlException
+            ErrorString = mEx.Message
             Select Case mEx.Number
                 Case 0
                     'Cannot connect to MySql

@@ -532,7 +532,7 @@ Public Module modTicket
                                         If Not File.Exists(System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName) Then Exit Try
 
                                         If Not Tempfiles.Contains(System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName) Then
-                                            Tempfiles.Add(AttachName)
+                                            Tempfiles.Add(System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName, System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName)
                                         End If
                                         BodyString &= "<tr><td><img src='" & HtmlText(System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName) & "'></td></tr>"
                                         GoTo SkipNormal
@@ -632,7 +632,7 @@ SkipNormal:
                                         If Not File.Exists(System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName) Then Exit Try
 
                                         If Not Tempfiles.Contains(System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName) Then
-                                            Tempfiles.Add(System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName)
+                                            Tempfiles.Add(System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName, System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName)
                                         End If
                                         BodyString &= "<table ><tr><td><img style='max-width:600px;' src='" & HtmlText(System.Environment.ExpandEnvironmentVariables("%Temp%\") & AttachName) & "'></td></tr>"
                                         GoTo SkipNormal2

@@ -67,7 +67,7 @@ Module modTimer
 
         Dim dTime As DateTime
         If Time.Length > 0 Then
-            If IsDate(Time) Then dTime = Time
+            If IsDate(Time) Then dTime = Time Else Return 0
         Else
             dTime = Now
         End If
@@ -83,7 +83,7 @@ Module modTimer
     Friend Function [Stop](ByVal TimerID As Integer, ByVal db As clsDB, Optional ByVal Time As String = "") As Integer
         Dim dTime As DateTime
         If Time.Length > 0 Then
-            If IsDate(Time) Then dTime = Time
+            If IsDate(Time) Then dTime = Time Else Return 0
         Else
             dTime = Now
         End If
