@@ -50,47 +50,38 @@ Public Class clsPlugin
     Public Sub Initialize()
 		Try
 			For Each p As EvvaLin.Interfaces.IAlert In AlertPlugin.Values
-                Try
-                    p.Initialize(PluginHost)
-                Catch ex As Exception
-                    LogEvent("Plugin Initialize Error: " + ex.Message)
-                End Try
+                InitializePlugin(AddressOf p.Initialize)
 			Next
 
 			For Each p As EvvaLin.Interfaces.ISync In SyncPlugin
-                Try
-                    p.Initialize(PluginHost)
-                Catch ex As Exception
-                    LogEvent("Plugin Initialize Error: " + ex.Message)
-                End Try
+                InitializePlugin(AddressOf p.Initialize)
 			Next
 
 			For Each p As EvvaLin.Interfaces.IClient In ClientPlugin
-                Try
-                    p.Initialize(PluginHost)
-                Catch ex As Exception
-                    LogEvent("Plugin Initialize Error: " + ex.Message)
-                End Try
+                InitializePlugin(AddressOf p.Initialize)
 			Next
 
 			For Each p As EvvaLin.Interfaces.IContact In ContactPlugin
-                Try
-                    p.Initialize(PluginHost)
-                Catch ex As Exception
-                    LogEvent("Plugin Initialize Error: " + ex.Message)
-                End Try
+                InitializePlugin(AddressOf p.Initialize)
 			Next
 
 			For Each p As EvvaLin.Interfaces.ITicket In TicketPlugin
-                Try
-                    p.Initialize(PluginHost)
-                Catch ex As Exception
-                    LogEvent("Plugin Initialize Error: " + ex.Message)
-                End Try
+                InitializePlugin(AddressOf p.Initialize)
 			Next
 		Catch ex As Exception
 		End Try
 	End Sub
+
+    ''' <summary>
+    ''' Gives one plugin the host, and logs and passes over a plugin whose Initialize throws.
+    ''' </summary>
+    Private Sub InitializePlugin(ByVal pluginInitialize As Action(Of EvvaLin.Interfaces.IControlCenter))
+        Try
+            pluginInitialize(PluginHost)
+        Catch ex As Exception
+            LogEvent("Plugin Initialize Error: " + ex.Message)
+        End Try
+    End Sub
 
     ''' <summary>
     ''' The order differs from Initialize: alert, client, sync, contact, ticket. Here the first

@@ -53,7 +53,7 @@ Module modDBHelper
         Try
             Return "'" & Format(CType(Time, DateTime), "yyyy-MM-dd HH:mm:ss") & "'"
         Catch ex As Exception
-            Return "'" & Format(Now, "yyyy-MM-dd HH:mm:ss") & "'"
+            Return TimeFormat(Now)
 
         End Try
     End Function
