@@ -18,21 +18,18 @@ Module MLoadEmbeddedDLLs
     End Sub
 
     Public Function CurrentDomain_AssemblyResolve(ByVal sender As Object, ByVal e As System.ResolveEventArgs) As [Assembly]
-        Dim Assembly As Assembly
         Dim EmbeddedDll As String = String.Format("{0}.{1}.dll", System.Reflection.Assembly.GetExecutingAssembly().GetName().Name, e.Name.Split(","c)(0))
 
         If Resources.Contains(EmbeddedDll) Then
             Using Stream As Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(EmbeddedDll)
                 Dim Block As Byte() = New Byte(CInt(Stream.Length)) {}
                 Stream.Read(Block, 0, CInt(Stream.Length))
-                Assembly = System.Reflection.Assembly.Load(Block)
+                Return System.Reflection.Assembly.Load(Block)
             End Using
         Else
             ' Returning Nothing lets the runtime report its usual load failure.
             Return Nothing
         End If
-
-        Return Assembly
     End Function
 
 End Module
