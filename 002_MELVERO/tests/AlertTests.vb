@@ -1,5 +1,5 @@
 ''' <summary>
-''' Alerts (J9) through clsAPI.Alert, and the Limit mended to follow the order.
+''' Alerts through clsAPI.Alert, and the Limit that follows the order.
 ''' </summary>
 Public Class AlertTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Clients (J4) through clsAPI.Client, and the faults mended in modClient, clsClient and clsUser.
+''' Clients through clsAPI.Client, modClient, clsClient and clsUser.
 ''' </summary>
 Public Class ClientTests
 

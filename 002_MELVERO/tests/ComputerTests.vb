@@ -1,5 +1,5 @@
 ''' <summary>
-''' Computers (J7) through clsAPI.Computer.
+''' Computers through clsAPI.Computer.
 ''' </summary>
 Public Class ComputerTests
 

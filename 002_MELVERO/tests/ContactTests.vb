@@ -1,5 +1,5 @@
 ''' <summary>
-''' Contacts (J6) through clsAPI.Contact, and the NetBiosName column mended in modContact.
+''' Contacts through clsAPI.Contact, and the NetBiosName column that modContact reads.
 ''' </summary>
 Public Class ContactTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Locations (J5) through clsAPI.Location.
+''' Locations through clsAPI.Location.
 ''' </summary>
 Public Class LocationTests
 

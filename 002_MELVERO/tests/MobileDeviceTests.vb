@@ -1,5 +1,5 @@
 ''' <summary>
-''' Mobile devices (J8) through clsAPI.MobileDevice, and setStatus mended to answer the rows it updated.
+''' Mobile devices through clsAPI.MobileDevice, and setStatus, which answers the rows it updated.
 ''' </summary>
 Public Class MobileDeviceTests
 

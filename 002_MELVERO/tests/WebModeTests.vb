@@ -1,5 +1,5 @@
 ''' <summary>
-''' J26: the API over the web control-center service, here the stand-in that .ci/webservice starts
+''' The API over the web control-center service, here the stand-in that .ci/webservice starts
 ''' at MELVERO_WEB_URL.
 ''' </summary>
 Public Class WebModeTests
