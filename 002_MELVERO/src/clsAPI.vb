@@ -96,17 +96,17 @@ Public Class clsAPI
             ' ends up lowercased too, so "Server=db;User Id=Bob" gives "bob".
             Dim sConns As String = MySQLConn.ConnectionString.ToLower
             Dim saConns As String() = sConns.Split(CChar(";"))
-            Dim version As String
+            Dim setting As String
             Dim aToks As String()
             Dim dConn As New System.Collections.Specialized.StringDictionary
-            For Each version In saConns
-                If version.Length > 0 Then
+            For Each setting In saConns
+                If setting.Length > 0 Then
                     ' Each nonempty segment must contain "=", or aToks(1) throws. A repeated key
                     ' makes Add throw ArgumentException, and text after a second "=" is dropped.
-                    aToks = version.Split(CChar("="))
+                    aToks = setting.Split(CChar("="))
                     dConn.Add(aToks(0), aToks(1))
                 End If
-            Next version
+            Next setting
             ' Only the "user id" spelling is read. With any other key the item is Nothing and
             ' ToString throws.
             m_UserName = dConn.Item("user id").ToString

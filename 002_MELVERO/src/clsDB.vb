@@ -500,13 +500,12 @@ Public Class clsDB
         If HTTPConnect Then
             Try
                 Start = Now
-                Dim rv() As Object = WebDB.getRowSet(WebUserName, WebPassword, HttpUtility.UrlEncode(sql).Replace("+", "%20"), Uri.EscapeDataString(System.Globalization.CultureInfo.CurrentCulture.Name))
-                Dim a As New ArrayList(rv)
+                Dim rv As New ArrayList(WebDB.getRowSet(WebUserName, WebPassword, HttpUtility.UrlEncode(sql).Replace("+", "%20"), Uri.EscapeDataString(System.Globalization.CultureInfo.CurrentCulture.Name)))
                 Dim ht As New Hashtable
                 ' The service returns a flat array of alternating name and value, e.g. [id, 5,
                 ' name, x]. An odd count fails at i + 1 and ends in Nothing.
-                For i As Integer = 0 To a.Count - 1 Step 2
-                    ht.Add(a(i).ToString, a(i + 1).ToString.Replace("%00", vbNullChar))
+                For i As Integer = 0 To rv.Count - 1 Step 2
+                    ht.Add(rv(i).ToString, rv(i + 1).ToString.Replace("%00", vbNullChar))
                 Next
 
                 POSTSQL("GRS" & sql)
@@ -625,7 +624,6 @@ Public Class clsDB
             Dim ds As DataSet
             Try
                 Start = Now
-                ds = Nothing
                 ds = WebDB.ExecuteDataTable(WebUserName, WebPassword, HttpUtility.UrlEncode(SQL).Replace("+", "%20"), Uri.EscapeDataString(System.Globalization.CultureInfo.CurrentCulture.Name))
                 POSTSQL("EDT" & SQL)
                 Return ds
