@@ -69,11 +69,11 @@ Public Class PluginInterfaceComplexDefinition(Of T, U, V As {New, IPluginInterfa
         Else
             ' A fresh provider is made per call. Instance has to be set before Key is read,
             ' because the key comes from the stored object.
-            Dim objTempStorage As New V()
-            objTempStorage.Instance = instance
+            Dim keyProvider As New V()
+            keyProvider.Instance = instance
 
             ' Only keep one of these No matter what
-            If InstanceTracker.ContainsKey(objTempStorage.Key) Then
+            If InstanceTracker.ContainsKey(keyProvider.Key) Then
                 ' The check comes first because Hashtable.Add throws ArgumentException on an
                 ' existing key, so the first instance with a key wins. A Nothing key makes
                 ' ContainsKey throw ArgumentNullException.
@@ -81,7 +81,7 @@ Public Class PluginInterfaceComplexDefinition(Of T, U, V As {New, IPluginInterfa
             End If
 
             ' The plugin itself is stored, not the provider, so lookups get the plugin object.
-            InstanceTracker.Add(objTempStorage.Key, instance)
+            InstanceTracker.Add(keyProvider.Key, instance)
             Return True
         End If
     End Function
@@ -102,8 +102,8 @@ Public Class PluginInterfaceAlertKeyProvider
             Return Alert.AlertNumber
         End Get
     End Property
-    Public WriteOnly Property Instance() As [Object] Implements IPluginInterfaceKeyProvider(Of Integer).Instance
-        Set(ByVal value As [Object])
+    Public WriteOnly Property Instance() As Object Implements IPluginInterfaceKeyProvider(Of Integer).Instance
+        Set(ByVal value As Object)
             ' Throws InvalidCastException for an object that does not implement IAlert. The other
             ' providers cast the same way.
             Alert = CType(value, IAlert)
@@ -119,8 +119,8 @@ Public Class PluginInterfaceConfigKeyProvider
             Return Config.ConfigurationNumber
         End Get
     End Property
-    Public WriteOnly Property Instance() As [Object] Implements IPluginInterfaceKeyProvider(Of Integer).Instance
-        Set(ByVal value As [Object])
+    Public WriteOnly Property Instance() As Object Implements IPluginInterfaceKeyProvider(Of Integer).Instance
+        Set(ByVal value As Object)
             Config = CType(value, IConfig)
         End Set
     End Property
@@ -134,8 +134,8 @@ Public Class PluginInterfaceGatherKeyProvider
             Return Gather.ConfigurationNumber
         End Get
     End Property
-    Public WriteOnly Property Instance() As [Object] Implements IPluginInterfaceKeyProvider(Of Integer).Instance
-        Set(ByVal value As [Object])
+    Public WriteOnly Property Instance() As Object Implements IPluginInterfaceKeyProvider(Of Integer).Instance
+        Set(ByVal value As Object)
             Gather = CType(value, IGather)
         End Set
     End Property
@@ -149,8 +149,8 @@ Public Class PluginInterfaceJobEngineKeyProvider
             Return JobEngine.EngineNumber
         End Get
     End Property
-    Public WriteOnly Property Instance() As [Object] Implements IPluginInterfaceKeyProvider(Of Integer).Instance
-        Set(ByVal value As [Object])
+    Public WriteOnly Property Instance() As Object Implements IPluginInterfaceKeyProvider(Of Integer).Instance
+        Set(ByVal value As Object)
             JobEngine = CType(value, IJobEngine)
         End Set
     End Property
@@ -164,8 +164,8 @@ Public Class PluginInterfaceMonitorKeyProvider
             Return Monitor.MonitorNumber
         End Get
     End Property
-    Public WriteOnly Property Instance() As [Object] Implements IPluginInterfaceKeyProvider(Of Integer).Instance
-        Set(ByVal value As [Object])
+    Public WriteOnly Property Instance() As Object Implements IPluginInterfaceKeyProvider(Of Integer).Instance
+        Set(ByVal value As Object)
             Monitor = CType(value, IMonitor)
         End Set
     End Property
@@ -181,8 +181,8 @@ Public Class PluginInterfaceRemoteScheduleKeyProvider
             Return RemoteSchedule.ScheduleGuid
         End Get
     End Property
-    Public WriteOnly Property Instance() As [Object] Implements IPluginInterfaceKeyProvider(Of String).Instance
-        Set(ByVal value As [Object])
+    Public WriteOnly Property Instance() As Object Implements IPluginInterfaceKeyProvider(Of String).Instance
+        Set(ByVal value As Object)
             RemoteSchedule = CType(value, IRemoteSchedule)
         End Set
     End Property
@@ -196,8 +196,8 @@ Public Class PluginInterfaceServiceCommandKeyProvider
             Return ServiceCommand.CommandNumber
         End Get
     End Property
-    Public WriteOnly Property Instance() As [Object] Implements IPluginInterfaceKeyProvider(Of Integer).Instance
-        Set(ByVal value As [Object])
+    Public WriteOnly Property Instance() As Object Implements IPluginInterfaceKeyProvider(Of Integer).Instance
+        Set(ByVal value As Object)
             ServiceCommand = CType(value, ISvcCommand)
         End Set
     End Property

@@ -406,49 +406,49 @@ Friend Class clsAgenthost
     Public Function GetID(ByVal Name As String, ByVal DataType As EvvaLin.Interfaces.IDDataTypes, ByVal StrictMode As Boolean) As Integer Implements EvvaLin.Interfaces.IControlCenter.GetID
         If Name = "" Then Return -9999
         Try
-            Dim cil As String = " Like "
+            Dim comparison As String = " Like "
             If StrictMode Then
-                cil = " = "
+                comparison = " = "
             End If
             Select Case DataType
                 Case EvvaLin.Interfaces.IDDataTypes.typeClient
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ClientID From Clients Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ClientID From Clients Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeComputer
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ComputerID From Computers Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ComputerID From Computers Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeContact
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ContactID From Contacts Where lastName" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ContactID From Contacts Where lastName" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeCustomCommand
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From Customcommands Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From Customcommands Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeGroup
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select GroupID From mastergroups Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select GroupID From mastergroups Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeLocation
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select LocationID From Locations Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select LocationID From Locations Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeSchedule
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ScheduleID From Schedules Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ScheduleID From Schedules Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeScript
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ScriptID From Scripts Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ScriptID From Scripts Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeSensorCheck
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select SensID From SensorChecks Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select SensID From SensorChecks Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeSupplierOrderTemplate
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select TemplateID From Templates Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select TemplateID From Templates Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeTicket
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select TicketID From Tickets Where Subject" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select TicketID From Tickets Where Subject" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeToolboxApplication
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select AppID From AvailableApps Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select AppID From AvailableApps Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeUser
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select UserID From Users Where Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select UserID From Users Where Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeCultureClient
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=1 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=1 and Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeCultureLocation
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=2 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=2 and Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeCultureContact
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=3 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=3 and Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeCultureDevice
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=4 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=4 and Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeCultureComputer
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=5 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=5 and Name" & comparison & CheckString(Name, ";"), "-9999"))
                 Case EvvaLin.Interfaces.IDDataTypes.typeCultureTicket
-                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=6 and Name" & cil & CheckString(Name, ";"), "-9999"))
+                    Return CInt(objPlugin.objdbtmr.GetValue("Select ID From ExtraField Where Form=6 and Name" & comparison & CheckString(Name, ";"), "-9999"))
             End Select
         Catch e As Exception
             Return -9999
@@ -458,8 +458,7 @@ Friend Class clsAgenthost
 
     Public Function GetDataSet(ByVal SQL As String) As System.Data.DataSet Implements EvvaLin.Interfaces.IControlCenter.GetDataSet
         Try
-            Dim ds As DataSet = objPlugin.objdbtmr.ExecuteDataTable(SQL)
-            Return ds
+            Return objPlugin.objdbtmr.ExecuteDataTable(SQL)
         Catch e As Exception
             Return Nothing
         End Try

@@ -190,13 +190,13 @@ Public Class clsPermissions
         Dim dsTmp As DataSet
         ' Backslashes are doubled because MySQL treats them as escapes inside string literals, and
         ' quotes are doubled. A Nothing name becomes an empty string.
-        Dim sTMP As String = "Select userid,ClientID,Email,Permissions,TicketLevel,OpenTickets,NewTickets,Secondary,MapiProfile,CommandLevel,Manager,LoginReport,LogoutReport,AuditLevel,TicketRouter,RegionID,GroupSecurity,Flags from Users Where Name='" & If(UserName, "").Replace("\", "\\").Replace("'", "''") & "' LIMIT 1;"
+        Dim sql As String = "Select userid,ClientID,Email,Permissions,TicketLevel,OpenTickets,NewTickets,Secondary,MapiProfile,CommandLevel,Manager,LoginReport,LogoutReport,AuditLevel,TicketRouter,RegionID,GroupSecurity,Flags from Users Where Name='" & If(UserName, "").Replace("\", "\\").Replace("'", "''") & "' LIMIT 1;"
         ' A name made only of digits is looked up as a UserID. The invariant culture keeps a comma
         ' out of the number text.
         If IsNumeric(UserName) Then
-            sTMP = "Select userid,ClientID,Email,Permissions,TicketLevel,OpenTickets,NewTickets,Secondary,MapiProfile,CommandLevel,Manager,LoginReport,LogoutReport,AuditLevel,TicketRouter,RegionID,GroupSecurity,Flags from Users Where UserID=" & CDbl(UserName).ToString(CultureInfo.InvariantCulture) & " LIMIT 1;"
+            sql = "Select userid,ClientID,Email,Permissions,TicketLevel,OpenTickets,NewTickets,Secondary,MapiProfile,CommandLevel,Manager,LoginReport,LogoutReport,AuditLevel,TicketRouter,RegionID,GroupSecurity,Flags from Users Where UserID=" & CDbl(UserName).ToString(CultureInfo.InvariantCulture) & " LIMIT 1;"
         End If
-        dsTmp = objdb.ExecuteDataTable(sTMP)
+        dsTmp = objdb.ExecuteDataTable(sql)
         If Not dsTmp Is Nothing Then
             If dsTmp.Tables(0).Rows.Count > 0 Then
                 For Each row As DataRow In dsTmp.Tables(0).Rows

@@ -126,8 +126,8 @@ Public Class clsPlugin
         ' The cutoff has one-second resolution and both queries use a strict "<". A row stamped in
         ' the same second as the cutoff is neither replayed nor deleted; it waits for a later
         ' pass.
-        Dim [cdate] As DateTime = Now()
-        Dim rs As DataSet = objdbtmr.ExecuteDataTable("Select * From PluginCalls Where LastDate<'" + [cdate].ToString("yyyy-MM-dd HH:mm:ss") + "' Order By LastDate")
+        Dim cutoff As DateTime = Now()
+        Dim rs As DataSet = objdbtmr.ExecuteDataTable("Select * From PluginCalls Where LastDate<'" + cutoff.ToString("yyyy-MM-dd HH:mm:ss") + "' Order By LastDate")
         If Not rs Is Nothing AndAlso rs.Tables(0).Rows.Count > 0 Then
             For Each dr As DataRow In rs.Tables(0).Rows
                 ' PluginType 1 is client, 2 is location, 3 is contact and 4 is ticket. Negative
@@ -197,14 +197,14 @@ Public Class clsPlugin
                                 ' Nothing, and the call below throws into the logged Catch.
                                 Dim ialert As EvvaLin.Interfaces.IAlert = CType(objPlugin.AlertPlugin(CInt(dr("PluginType"))), EvvaLin.Interfaces.IAlert)
                                 ' For alert rows, the ID column is a contact ID, not a ticket ID.
-                                Dim tkinfo As EvvaLin.Interfaces.ContactInfo = objPlugin.GetContactInfo(CInt(dr("ID")))
+                                Dim contact As EvvaLin.Interfaces.ContactInfo = objPlugin.GetContactInfo(CInt(dr("ID")))
 
                                 ' The parameter order differs from the ticket case: Param1 and
                                 ' Param2 are integers here, while Param3 and Param4 are passed as
                                 ' text.
-                                ialert.ExecuteAlert(tkinfo, CInt(dr("Param1")), CInt(dr("Param2")), dr("Param3").ToString(), dr("Param4").ToString())
+                                ialert.ExecuteAlert(contact, CInt(dr("Param1")), CInt(dr("Param2")), dr("Param3").ToString(), dr("Param4").ToString())
 
-                                tkinfo = Nothing
+                                contact = Nothing
                             Catch ex As Exception
                                 LogEvent("Plugin Alert Plugin Error: " + ex.Message)
                             End Try
@@ -220,7 +220,7 @@ Public Class clsPlugin
 
         End Try
         rs = Nothing
-        objdbtmr.Execute("Delete From PluginCalls Where LastDate<'" + [cdate].ToString("yyyy-MM-dd HH:mm:ss") + "'")
+        objdbtmr.Execute("Delete From PluginCalls Where LastDate<'" + cutoff.ToString("yyyy-MM-dd HH:mm:ss") + "'")
     End Sub
     Public Function MD5hash(ByVal FileName As String) As String
         MD5hash = ""

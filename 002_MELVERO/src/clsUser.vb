@@ -42,14 +42,14 @@ Imports System.Collections
         LoadUserInfo()
     End Sub
     Private Sub LoadUserInfo()
-        Dim f As New UserInfo
+        Dim info As New UserInfo
         Dim sql As String = "Select UserID, ClientID, Users.Name, Email, Permissions, Last_date, Last_User, Flags," & _
                        " TicketLevel, OpenTickets, NewTickets, Secondary, MapiProfile, CommandLevel, Manager, LoginReport," & _
                        " LogoutReport, AuditLevel, TicketRouter, RegionID, Regions.Name, Users.GroupSecurity, FolderID from users" & _
                        " left join regions on regions.id = users.regionid" & _
                        " where users.Name = " & CheckString(m_UserName, " Limit 1")
         Dim Data As DataRow = m_objDB.ExecuteDataRow(sql)
-        With f
+        With info
             .UserID = CInt(Data("UserID"))
             .ClientID = Data("ClientID").ToString
             .Name = Data("Name").ToString
@@ -74,7 +74,7 @@ Imports System.Collections
             .GroupSecurity = CInt(Data("GroupSecurity"))
             .FolderID = CInt(Data("FolderID"))
         End With
-        m_UserInfo = f
+        m_UserInfo = info
     End Sub
     Public Function getUserPermissions(ByVal UserID As Integer, ByVal Table As String) As String
         Return New clsPermissions(getUserName(UserID), m_objDB).ClientWhere("AND", False, Table, False, "")
