@@ -21,7 +21,7 @@ Public Module modTicket
                                  Optional ByVal argMonitorId As Integer = 0, _
                                  Optional ByVal argGroupId As Integer = 0, _
                                  Optional ByVal TicketRequestData As String = "") As Integer
-        Dim intLastInsertID As Object
+        Dim clientFlag As Object
         Dim retVal As Object
         Try
             If clientid = 0 And ComputerID > 0 Then
@@ -32,8 +32,8 @@ Public Module modTicket
                 End Try
             End If
             If clientid > 0 And level = 0 Then
-                intLastInsertID = MySqlHelperExecuteScalar(sqlconn, "Select CAST(Flags & 1 AS SIGNED) from Clients Where ClientID=" & clientid)
-                If intLastInsertID Is Nothing OrElse CInt(intLastInsertID) <> 1 Then
+                clientFlag = MySqlHelperExecuteScalar(sqlconn, "Select CAST(Flags & 1 AS SIGNED) from Clients Where ClientID=" & clientid)
+                If clientFlag Is Nothing OrElse CInt(clientFlag) <> 1 Then
                     level = 1
                 End If
             ElseIf clientid = 0 And level = 0 Then
@@ -47,7 +47,7 @@ Public Module modTicket
                 retVal = MySqlHelperExecuteScalar(sqlconn, "Select LAST_INSERT_ID();")
                 If retVal Is Nothing Then Return 0
                 If TicketRequestData <> "" Then
-                    CreateTicketItem(CInt(retVal), 1, TicketRequestData, "", UserID, clientid, 0, sqlconn)
+                    CreateTicketItem(CInt(retVal), clsTicket.TicketType.Create, TicketRequestData, "", UserID, clientid, 0, sqlconn)
                 End If
 
                 Return CInt(retVal)
@@ -77,21 +77,20 @@ Public Module modTicket
         Optional ByVal TimeWhen As String = "NOW()", Optional ByVal SENDEMAIL As Boolean = True) As Integer
         Try
             Select Case mType
-                Case 4
+                Case clsTicket.TicketType.Ticket_Assigned
                     mData = "Ticket Assigned on " & Now() & " to " & mData
-                Case 5
+                Case clsTicket.TicketType.Ticket_Opened
                     mData = "Ticket Opened on " & Now() & " by " & mData & "." & vbCrLf & vbCrLf & "Work has started on your ticket."
-                Case 7
+                Case clsTicket.TicketType.Appointment
                     mData = "Appointment Scheduled for " & mData
-                Case 10
+                Case clsTicket.TicketType.Ticket_Elevate
                     mData = "Ticket Elevated  on " & Now() & vbCrLf & vbCrLf & mData
             End Select
             Dim Subject As String
-            Dim DueDate As Date
             Dim CCemail As String
             Dim FromName As String
             Dim sqlcmd As String
-            Dim BodyAttach As Integer
+            Dim ticketDataID As Integer
             If attach Is Nothing And m_Filename.Trim() <> "" And File.Exists(m_Filename) Then
                 attach = GetFileasByte(m_Filename)
                 sqlcmd = "INSERT INTO ticketdata (TicketID,DataType,Data,Address,UserID) Values (" & mTicketID & "," & mType & "," & CheckString(mData & "<-Message Headers->" & Headers & "<-Attachment->" & vbCrLf & m_Filename.Substring(m_Filename.LastIndexOf("\") + 1) & vbCrLf & attach.Length, ",") & CheckString(Address, ",") & UserID & ");"
@@ -103,44 +102,43 @@ Public Module modTicket
             End If
 
             ESQL(sqlconn, sqlcmd)
-            BodyAttach = CInt(MySqlHelperExecuteScalar(sqlconn, "SELECT MAX(TicketDataID) FROM TicketData WHERE TicketID=" & mTicketID & " AND DataType=" & mType & ";"))
-            If BodyAttach < 1 Then
+            ticketDataID = CInt(MySqlHelperExecuteScalar(sqlconn, "SELECT MAX(TicketDataID) FROM TicketData WHERE TicketID=" & mTicketID & " AND DataType=" & mType & ";"))
+            If ticketDataID < 1 Then
                 Return 0
             End If
             Dim attachData As String = mData
             'Update attachment if present.
             If Not attach Is Nothing Then
-                MySqlHelperCommandExecute(sqlconn, "Update TicketData Set Attachment=?alfa Where TicketDataID=" & BodyAttach, "?alfa", attach)
+                MySqlHelperCommandExecute(sqlconn, "Update TicketData Set Attachment=?alfa Where TicketDataID=" & ticketDataID, "?alfa", attach)
             End If
             If mMins > 0 Then
                 Dim desc As String = mData
                 If mData.IndexOf("<-Message Headers->") > -1 Then desc = mData.Substring(0, mData.IndexOf("<-Message Headers->") - 1)
-                Dim TimeSlipNum As Integer = ESQL(sqlconn, "Insert Into TimeSlips (UserID,ClientID,TicketID,Hours,Mins,Date,Description,Category) Values(" & UserID & "," & mClientID & "," & mTicketID & "," & mMins \ 60 & "," & mMins Mod 60 & "," & TimeWhen & "," & modDBHelper.CheckString(desc, ",") & TimeCategory & ");")
+                ESQL(sqlconn, "Insert Into TimeSlips (UserID,ClientID,TicketID,Hours,Mins,Date,Description,Category) Values(" & UserID & "," & mClientID & "," & mTicketID & "," & mMins \ 60 & "," & mMins Mod 60 & "," & TimeWhen & "," & modDBHelper.CheckString(desc, ",") & TimeCategory & ");")
             End If
             Dim AlertUser As String = ""
             CCemail = ""
             Subject = ""
-            DueDate = Nothing
             FromName = ""
 
-            If mType <> 4 Then
+            If mType <> clsTicket.TicketType.Ticket_Assigned Then
                 ESQL(sqlconn, "Update Tickets set UpdateDate=now() where TicketID=" & mTicketID)
             Else
                 ESQL(sqlconn, "Update Tickets Set UpdateDate=now(),UserID=" & UserID & " where TicketID=" & mTicketID)
             End If
 
             Try
-                Using tds As DataSet = MySqlHelperExecuteDataset(sqlconn, "Select Tickets.RequestorEmail,Tickets.CCEmail,Tickets.Subject,Users.Email,Users.Name as Usersname,u.Email,u.Name,TicketData.Address From ((TicketData  join Tickets on TicketData.TicketID=Tickets.TicketID) left join Users on Tickets.UserID=Users.UserID) left join Users u on Ticketdata.UserID=u.UserID WHERE TicketDataID=" & BodyAttach)
+                Using tds As DataSet = MySqlHelperExecuteDataset(sqlconn, "Select Tickets.RequestorEmail,Tickets.CCEmail,Tickets.Subject,Users.Email,Users.Name as Usersname,u.Email,u.Name,TicketData.Address From ((TicketData  join Tickets on TicketData.TicketID=Tickets.TicketID) left join Users on Tickets.UserID=Users.UserID) left join Users u on Ticketdata.UserID=u.UserID WHERE TicketDataID=" & ticketDataID)
                     If Not tds Is Nothing AndAlso tds.Tables(0).Rows.Count > 0 Then
                         For Each dr As DataRow In tds.Tables(0).Rows
-                            If mType = 4 Then
+                            If mType = clsTicket.TicketType.Ticket_Assigned Then
                                 If dr.IsNull("Email") Then
                                     AlertUser = ""
                                 Else
                                     AlertUser = dr.Item("Email").ToString
                                 End If
                                 CCemail = ""
-                            ElseIf mType = 7 Then
+                            ElseIf mType = clsTicket.TicketType.Appointment Then
                                 If dr.IsNull("Email") Then
                                     AlertUser = ""
                                 Else
@@ -151,7 +149,7 @@ Public Module modTicket
                                 Else
                                     CCemail = dr.Item("RequestorEmail").ToString
                                 End If
-                            ElseIf Address.Length > 0 And mType = 2 Then
+                            ElseIf Address.Length > 0 And mType = clsTicket.TicketType.Response Then
                                 If dr.IsNull("Email") Then
                                     AlertUser = ""
                                 Else
@@ -196,7 +194,7 @@ Public Module modTicket
                             Else
                                 FromName = dr.Item("Name").ToString
                             End If
-                            If mType = 1 Then
+                            If mType = clsTicket.TicketType.Create Then
                                 FromName = "Support"
                             End If
                             Exit For
@@ -208,7 +206,7 @@ Public Module modTicket
             Dim mBody As String
             mBody = ""
             Try
-                If mType = 5 Then
+                If mType = clsTicket.TicketType.Ticket_Opened Then
                     ESQL(sqlconn, "Update Tickets Set UserID=" & UserID & ",Status=2,UpdateDate=Now() where TicketID=" & mTicketID)
                     Dim tempBody As String = MySqlHelperExecuteScalar(sqlconn, "Select Data From TicketData Where DataType=1 and TicketID=" & mTicketID, "").ToString
                     If tempBody.IndexOf("Subject:") > -1 Then
@@ -220,14 +218,14 @@ Public Module modTicket
                     tempBody = vbCrLf & vbCrLf & vbCrLf & "  " & tempBody
                     mData &= tempBody
                 End If
-                If mType = 6 Then
+                If mType = clsTicket.TicketType.Ticket_Finish Then
                     mData = "Ticket Finished on " & Now() & vbCrLf & mData & "<BR>" & GenerateFinishMessage(sqlconn, mTicketID, Subject)
                 End If
                 mData &= vbCrLf & vbCrLf & Prop(FromName & "Signature", Prop("TicketSignature", "", sqlconn), sqlconn).ToString & vbCrLf
                 If Prop("SendReadingView", "0", sqlconn) Then
-                    If mType = 4 Then
+                    If mType = clsTicket.TicketType.Ticket_Assigned Then
                         mData = ReadingViewRev(mTicketID, sqlconn, True, Nothing)
-                    ElseIf mType <> 1 Then
+                    ElseIf mType <> clsTicket.TicketType.Create Then
                         mData = ReadingViewRev(mTicketID, sqlconn, True, Nothing, True)
                     End If
                 End If
@@ -242,7 +240,7 @@ Public Module modTicket
             End Try
 
             Select Case mType
-                Case 1
+                Case clsTicket.TicketType.Create
                     'Send New Rickets EMails to Default and Client EMail addresses
                     Try
                         If Prop("NewTicketNotification" & mClientID, "", sqlconn).Length > 1 Then
@@ -262,7 +260,7 @@ Public Module modTicket
                             SendTicketEMail(GenerateSupportMessage(Subject, mTicketID, sqlconn) & "<br>" & mData, "[%SITENAME% #" & mTicketID & "] New- " & Subject, CCemail, AlertUser, "", sqlconn, FromName)
                         End If
                     End If
-                Case 2
+                Case clsTicket.TicketType.Response
                     'Send Ticket Response
                     If SENDEMAIL AndAlso Prop("TicketResponseEmail", "True", sqlconn) Then
                         If mBody <> mData Then
@@ -272,7 +270,7 @@ Public Module modTicket
                             SendTicketEMail(mData, "[%SITENAME% #" & mTicketID & "] - " & Subject, CCemail, AlertUser, m_Filename, sqlconn, FromName)
                         End If
                     End If
-                Case 4
+                Case clsTicket.TicketType.Ticket_Assigned
                     ESQL(sqlconn, "Update Tickets Set UpdateDate=Now() where TicketID=" & mTicketID)
                     'Send ticket Steal Response
                     If SENDEMAIL AndAlso Prop("TicketStealEmail", "True", sqlconn) Then
@@ -283,7 +281,7 @@ Public Module modTicket
                             SendTicketEMail(mData, "[%SITENAME% #" & mTicketID & "] - New Ticket - " & Subject, CCemail, AlertUser, "", sqlconn, FromName)
                         End If
                     End If
-                Case 5
+                Case clsTicket.TicketType.Ticket_Opened
                     'Send Ticket Opened Response
                     If SENDEMAIL AndAlso Prop("TicketOpenEmail", "True", sqlconn) Then
                         If mBody <> mData Then
@@ -293,7 +291,7 @@ Public Module modTicket
                             SendTicketEMail(mData, "[%SITENAME% #" & mTicketID & "] Opened - " & Subject, CCemail, AlertUser, m_Filename, sqlconn, FromName)
                         End If
                     End If
-                Case 6
+                Case clsTicket.TicketType.Ticket_Finish
                     ESQL(sqlconn, "Update Tickets set UpdateDate=now(),status=4 where TicketID=" & mTicketID)
                     'Send Ticket Finished response.
                     If SENDEMAIL AndAlso Prop("TicketFinishEmail", "True", sqlconn) Then
@@ -305,7 +303,7 @@ Public Module modTicket
                         End If
                     End If
 
-                Case 7
+                Case clsTicket.TicketType.Appointment
                     'Send Appointment.
                     If SENDEMAIL AndAlso Prop("TicketApptEmail", "True", sqlconn) Then
                         If mBody <> mData Then
@@ -315,23 +313,22 @@ Public Module modTicket
                             SendTicketEMail(mData, "[%SITENAME% #" & mTicketID & "] Appointment - " & Subject, CCemail, AlertUser, m_Filename, sqlconn, FromName)
                         End If
                     End If
-                Case 10
+                Case clsTicket.TicketType.Ticket_Elevate
 
                     ESQL(sqlconn, "Update Tickets Set UserID=0,LEVEL=IF(LEVEL=5,5,LEVEL+1),Status=1,UpdateDate=Now() where TicketID=" & mTicketID)
-                Case 15 'Order 
-                    ESQL(sqlconn, "Insert Into orderparts (OrderPartID,Status) Values(" & BodyAttach & ",1);")
-                Case 17
-                    ESQL(sqlconn, "Insert Into quotes (quoteID,Status) Values(" & BodyAttach & ",1);")
+                Case clsTicket.TicketType.Parts_Ordered 'Order 
+                    ESQL(sqlconn, "Insert Into orderparts (OrderPartID,Status) Values(" & ticketDataID & ",1);")
+                Case clsTicket.TicketType.Quote_Request
+                    ESQL(sqlconn, "Insert Into quotes (quoteID,Status) Values(" & ticketDataID & ",1);")
             End Select
             Try
                 For Each TP As ITicket In objPlugin.TicketPlugin
-                    Dim plugin As TicketInfo = objPlugin.GetTicketInfo(mTicketID)
-                    TP.UpdateTicket(plugin, mType, attachData, Address, UserID)
+                    TP.UpdateTicket(objPlugin.GetTicketInfo(mTicketID), mType, attachData, Address, UserID)
                 Next
             Catch ex As Exception
 
             End Try
-            Return BodyAttach
+            Return ticketDataID
         Catch
             Return 0
         End Try
@@ -355,7 +352,7 @@ Public Module modTicket
 #End Region
 #Region "SendTicketEMail"
     Friend Function SendTicketEMail(ByVal mBody As String, ByVal mSubject As String, ByVal mCC As String, ByVal mTo As String, ByVal mAttach As String, ByRef sqlconn As clsDB, ByVal Username As String) As Boolean
-        Dim BodyCount As Integer = 1
+        Dim hasAttachName As Integer = 1
         Dim sqlcmd As String
         Dim ReturnBool As Boolean = False
         Dim attachment As Byte()
@@ -387,8 +384,8 @@ Public Module modTicket
                 sqlcmd = "Insert Into OutGoingEmails (`From`,`To`,`CC`,`Subject`,`Body`,`AttachName`,`Attachment`) " & _
                 "Values(" & CheckString(Username, ",") & _
                 CheckString(mTo, ",") & CheckString(newCCs, ",") & CheckString(mSubject, ",") & CheckString(mBody, ",")
-                If Not mAttach Is Nothing AndAlso mAttach.Length > 1 Then BodyCount = 1 Else BodyCount = 0
-                If BodyCount And (File.Exists(mAttach)) Then
+                If Not mAttach Is Nothing AndAlso mAttach.Length > 1 Then hasAttachName = 1 Else hasAttachName = 0
+                If hasAttachName And (File.Exists(mAttach)) Then
                     attachment = GetFileasByte(mAttach)
                     sqlcmd = sqlcmd & CheckString(mAttach, ",") & "?alfa)"
                     MySqlHelperCommandExecute(sqlconn, sqlcmd, "?alfa", attachment)
@@ -407,61 +404,61 @@ Public Module modTicket
     End Function
 #End Region
     Friend Function CreateMSG(ByVal ticketid As Integer, ByVal BodyData As String, ByRef objdb As clsDB) As String
-        Dim FromName As String = ""
+        Dim message As String = ""
         Try
             Dim mTicketDS As DataSet = objdb.ExecuteDataTable("Select Tickets.Subject,Computers.ComputerID,Computers.Name,Computers.Username,Clients.ClientID,Clients.Company,Clients.Address1,Clients.City,Clients.State,Clients.Phone,Locations.LocationID,Locations.Name,Locations.Address,Locations.City,Locations.State,Locations.Phone,Contacts.ContactID,Contacts.Firstname,Contacts.Lastname,Contacts.Phone,Contacts2.ContactID,Contacts2.Firstname,Contacts2.Lastname,Contacts2.Phone From ((((Tickets Left Join Clients on Tickets.ClientID=Clients.ClientID) Left Join Computers on Tickets.ComputerID=Computers.ComputerID) Left Join Locations on Computers.LocationID=Locations.LocationID) Left Join Contacts on Computers.ContactID=Contacts.ContactID) Left Join Contacts Contacts2 on Tickets.RequestorEmail=Contacts2.Email Where Tickets.TicketID=" & ticketid)
             If Not mTicketDS Is Nothing AndAlso mTicketDS.Tables(0).Rows.Count > 0 Then
                 For Each dr As DataRow In mTicketDS.Tables(0).Rows
                     If dr.IsNull(1) = False And dr.IsNull(1) = False And dr.IsNull(2) = False And dr.IsNull(3) = False Then
-                        FromName &= dr.Item(2).ToString & "\" & dr.Item(3).ToString + vbCrLf
+                        message &= dr.Item(2).ToString & "\" & dr.Item(3).ToString + vbCrLf
                     End If
                     If dr.IsNull(4) = False And dr.IsNull(5) = False Then
-                        FromName &= dr.Item(5).ToString & vbCrLf
+                        message &= dr.Item(5).ToString & vbCrLf
                     End If
                     If dr.IsNull(10) = False And dr.IsNull(11) = False Then
-                        FromName &= dr.Item(11).ToString & vbCrLf
+                        message &= dr.Item(11).ToString & vbCrLf
                         If dr.IsNull(12) = False And dr.IsNull(13) = False And dr.IsNull(14) = False Then
-                            FromName &= dr.Item(12).ToString & ", " & dr.Item(13).ToString & " " & dr.Item(14).ToString & vbCrLf
+                            message &= dr.Item(12).ToString & ", " & dr.Item(13).ToString & " " & dr.Item(14).ToString & vbCrLf
                         End If
                         If dr.IsNull(15) = False AndAlso dr.Item(15).ToString.Length > 1 Then
-                            FromName &= dr.Item(15).ToString & vbCrLf
+                            message &= dr.Item(15).ToString & vbCrLf
                         End If
                     Else
                         If dr.IsNull(6) = False And dr.IsNull(7) = False And dr.IsNull(8) = False Then
-                            FromName &= dr.Item(6).ToString & ", " & dr.Item(7).ToString & " " & dr.Item(8).ToString & vbCrLf
+                            message &= dr.Item(6).ToString & ", " & dr.Item(7).ToString & " " & dr.Item(8).ToString & vbCrLf
                         End If
                         If dr.IsNull(9) = False AndAlso dr.Item(9).ToString.Length > 1 Then
-                            FromName &= dr.Item(9).ToString & vbCrLf
+                            message &= dr.Item(9).ToString & vbCrLf
                         End If
                     End If
                     If dr.IsNull(16) = False And dr.IsNull(17) = False And dr.IsNull(18) = False Then
-                        FromName &= dr.Item(17).ToString & " " & dr.Item(18).ToString
-                        If dr.IsNull(19) = False Then FromName &= " - " & dr.Item(19).ToString
-                        FromName &= vbCrLf
+                        message &= dr.Item(17).ToString & " " & dr.Item(18).ToString
+                        If dr.IsNull(19) = False Then message &= " - " & dr.Item(19).ToString
+                        message &= vbCrLf
                     ElseIf dr.IsNull(20) = False And dr.IsNull(21) = False And dr.IsNull(22) = False Then
-                        FromName &= dr.Item(21).ToString & " " & dr.Item(22).ToString
-                        If dr.IsNull(23) = False Then FromName &= " - " & dr.Item(23).ToString
-                        FromName &= vbCrLf
+                        message &= dr.Item(21).ToString & " " & dr.Item(22).ToString
+                        If dr.IsNull(23) = False Then message &= " - " & dr.Item(23).ToString
+                        message &= vbCrLf
                     End If
                     If dr.IsNull(0) = False Then
-                        FromName &= "Subject: " & dr.Item(0).ToString & vbCrLf
+                        message &= "Subject: " & dr.Item(0).ToString & vbCrLf
                     End If
                 Next
             End If
             mTicketDS = Nothing
-            FromName &= BodyData & vbCrLf
+            message &= BodyData & vbCrLf
         Catch
 
         End Try
-        Return FromName
+        Return message
     End Function
     Friend Function GetFileasByte(ByVal Filename As String) As Byte()
         If File.Exists(Filename) Then
             Dim fs As FileStream = New FileStream(Filename, FileMode.Open)
-            Dim Imagedata(CInt(fs.Length) - 1) As Byte
-            fs.Read(Imagedata, 0, fs.Length)
+            Dim fileData(CInt(fs.Length) - 1) As Byte
+            fs.Read(fileData, 0, fs.Length)
             fs.Close()
-            Return Imagedata
+            Return fileData
         Else
             Return Nothing
         End If
@@ -500,7 +497,7 @@ Public Module modTicket
         Dim ds As DataSet = Nothing
         Try
             'Get Ticket Notes for Ticket
-            Dim QuotedMessage As Boolean = False
+            Dim inAttachmentTable As Boolean = False
             Dim sqlcmd As String = "Select ticketdata.TicketDataID,ticketdata.Datatype,Left(ticketdata.Data,1000) AS Data,Length(ticketdata.Attachment) as AttachLen,ticketdata.Address,ticketdata.ticketdataDate, TicketDataTypes.TicketDataType,Users.Email,Users.Name as Usersname From TicketData left join Users on TicketData.UserID=Users.UserID " & _
                      " left join ticketdatatypes  on TicketData.DataType=ticketdatatypes.TicketDataID WHERE TicketData.TicketID=" & TicketID
             Dim AttachName As String
@@ -521,8 +518,8 @@ Public Module modTicket
                         Catch
                             AttachName = ""
                         End Try
-                        If QuotedMessage Then
-                            If CInt(dr.Item("DataType")) = 11 Then
+                        If inAttachmentTable Then
+                            If CInt(dr.Item("DataType")) = clsTicket.TicketType.Attachment Then
                                 Try
                                     If Not Tempfiles Is Nothing AndAlso _
                                     (System.IO.Path.GetExtension(AttachName) = ".gif" Or _
@@ -543,14 +540,14 @@ Public Module modTicket
                                 End Try
                             Else
                                 BodyString &= "</table>"
-                                QuotedMessage = False
+                                inAttachmentTable = False
                             End If
                         End If
 SkipNormal:
-                        If QuotedMessage = False Then
+                        If inAttachmentTable = False Then
                             BodyString &= "<Table Width=100% Cellpadding=0 cellspacing=0 border=0>"
-                            If CInt(dr("DataType")) <> 4 AndAlso CInt(dr("DataType")) <> 199 AndAlso CInt(dr("DataType")) <> 11 OrElse
-                            (CInt(dr("DataType")) = 3 And dr.Item("Data").ToString.StartsWith("Stalled") = False) Then
+                            If CInt(dr("DataType")) <> clsTicket.TicketType.Ticket_Assigned AndAlso CInt(dr("DataType")) <> 199 AndAlso CInt(dr("DataType")) <> clsTicket.TicketType.Attachment OrElse
+                            (CInt(dr("DataType")) = clsTicket.TicketType.CommentAdded And dr.Item("Data").ToString.StartsWith("Stalled") = False) Then
                                 BodyString &= "<tr><td Valign=top align=left colspan=2 ><nobr>" & HtmlText(dr("TicketDataType")) & " by "
                                 If dr.IsNull("Usersname") Then
                                     Dim matchres As String = System.Text.RegularExpressions.Regex.Match(dr("Address").ToString, "[a-zA-Z0-9_\-\.\&\^\~\$\#\*]+@[a-zA-Z0-9_\-\.]+\.[a-zA-Z]{2,5}").Groups(0).Value.ToString
@@ -563,11 +560,11 @@ SkipNormal:
                                 BodyString &= dr("ticketdataDate").ToString & "</nobr></td></tr>"
                             End If
 
-                            If CInt(dr("DataType")) <> 5 AndAlso CInt(dr("DataType")) <> 11 Then
+                            If CInt(dr("DataType")) <> clsTicket.TicketType.Ticket_Opened AndAlso CInt(dr("DataType")) <> clsTicket.TicketType.Attachment Then
                                 BodyString &= "<tr>"
-                                If CInt(dr("DataType")) = 1 Then
+                                If CInt(dr("DataType")) = clsTicket.TicketType.Create Then
                                     BodyString &= "<td colspan=2 Align=left Style='Color:DarkGreen;'><font><font size=+3><b>→</b></font>&nbsp;"
-                                ElseIf CInt(dr("DataType")) = 4 OrElse CInt(dr("DataType")) = 1 OrElse CInt(dr("DataType")) = 5 OrElse (CInt(dr("DataType")) = 3 And dr.Item("Data").ToString.StartsWith("Stalled")) Then
+                                ElseIf CInt(dr("DataType")) = clsTicket.TicketType.Ticket_Assigned OrElse CInt(dr("DataType")) = clsTicket.TicketType.Create OrElse CInt(dr("DataType")) = clsTicket.TicketType.Ticket_Opened OrElse (CInt(dr("DataType")) = clsTicket.TicketType.CommentAdded And dr.Item("Data").ToString.StartsWith("Stalled")) Then
                                     BodyString &= "<td colspan=2 Align=left><font>*&nbsp;"
                                 Else
                                     If dr.IsNull("Usersname") Then
@@ -579,7 +576,7 @@ SkipNormal:
                                 End If
                                 Dim Body As String = dr("Data").ToString.Trim
 
-                                Dim qm1 As String = ""
+                                Dim bodyText As String = ""
                                 'Here we strip all of the blank lines that follow the From: line.
                                 Try
                                     If Body.LastIndexOf("<-Message Headers->") > -1 Then
@@ -595,28 +592,28 @@ SkipNormal:
 
                                     Dim Match As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(Body, "^ *(From\:|____|-----|\&gt\;|>|->)", System.Text.RegularExpressions.RegexOptions.Multiline)
                                     If Match.Success Then
-                                        qm1 &= Body.Substring(0, Match.Groups(1).Index)
-                                        If qm1.EndsWith(vbCrLf) Then qm1 = qm1.Substring(0, qm1.Length - 2)
-                                        qm1 &= "<span onclick=""this.innerHTML=t" & dr("TicketDataID").ToString & ".innerHTML; """ & "><font color1=blue style='cursor:hand;'>...<u>quoted message</u>...</font></span><a id='t" & dr("TicketDataID").ToString & "' style='text-decoration:none;display:none;'>"
-                                        qm1 &= Body.Substring(Match.Groups(1).Index)
-                                        qm1 &= "</a>"
+                                        bodyText &= Body.Substring(0, Match.Groups(1).Index)
+                                        If bodyText.EndsWith(vbCrLf) Then bodyText = bodyText.Substring(0, bodyText.Length - 2)
+                                        bodyText &= "<span onclick=""this.innerHTML=t" & dr("TicketDataID").ToString & ".innerHTML; """ & "><font color1=blue style='cursor:hand;'>...<u>quoted message</u>...</font></span><a id='t" & dr("TicketDataID").ToString & "' style='text-decoration:none;display:none;'>"
+                                        bodyText &= Body.Substring(Match.Groups(1).Index)
+                                        bodyText &= "</a>"
                                     Else
                                         If Body.IndexOf("you wrote:") > -1 Then
-                                            qm1 &= Body.Substring(0, Body.IndexOf("you wrote:") + 10)
-                                            If qm1.EndsWith(vbCrLf) Then qm1 = qm1.Substring(0, qm1.Length - 2)
-                                            qm1 &= "<span onclick=""this.innerHTML=t" & dr("TicketDataID").ToString & ".innerHTML; """ & "><font color1=blue style='cursor:hand;'>...<u><b>quoted message</b></u>...</font></span><a id='t" & dr("TicketDataID").ToString & "' style='text-decoration:none;display:none;'>"
-                                            qm1 &= Body.Substring(Body.IndexOf("you wrote:") + 10)
-                                            qm1 &= "</a>"
+                                            bodyText &= Body.Substring(0, Body.IndexOf("you wrote:") + 10)
+                                            If bodyText.EndsWith(vbCrLf) Then bodyText = bodyText.Substring(0, bodyText.Length - 2)
+                                            bodyText &= "<span onclick=""this.innerHTML=t" & dr("TicketDataID").ToString & ".innerHTML; """ & "><font color1=blue style='cursor:hand;'>...<u><b>quoted message</b></u>...</font></span><a id='t" & dr("TicketDataID").ToString & "' style='text-decoration:none;display:none;'>"
+                                            bodyText &= Body.Substring(Body.IndexOf("you wrote:") + 10)
+                                            bodyText &= "</a>"
                                         Else
-                                            qm1 = Body
+                                            bodyText = Body
                                         End If
                                     End If
                                 Catch
-                                    qm1 = ""
+                                    bodyText = ""
                                 End Try
-                                qm1 = qm1.Replace("   ", " ").Replace("  ", " ").Replace("  ", " ").Replace("<p><br></p>", "").Replace(vbCrLf & " ", vbCrLf).Replace(";" & vbCrLf, ";").Replace(">" & vbCrLf, ">").Replace(" " & vbCrLf, vbCrLf).Replace(vbCrLf & vbCrLf, vbCrLf).Replace(vbCrLf & vbCrLf, vbCrLf).Replace(vbCrLf, "<br>").Replace("<br><br><br>", "<br>").Replace("<br><br>", "<br>").Replace("<br><br>", "<br>").Replace("<br><br>", "<br>")
+                                bodyText = bodyText.Replace("   ", " ").Replace("  ", " ").Replace("  ", " ").Replace("<p><br></p>", "").Replace(vbCrLf & " ", vbCrLf).Replace(";" & vbCrLf, ";").Replace(">" & vbCrLf, ">").Replace(" " & vbCrLf, vbCrLf).Replace(vbCrLf & vbCrLf, vbCrLf).Replace(vbCrLf & vbCrLf, vbCrLf).Replace(vbCrLf, "<br>").Replace("<br><br><br>", "<br>").Replace("<br><br>", "<br>").Replace("<br><br>", "<br>").Replace("<br><br>", "<br>")
 
-                                BodyString &= qm1 & "</font></td></tr>"
+                                BodyString &= bodyText & "</font></td></tr>"
                             End If
                             BodyString &= "<tr><td colspan=2 >&nbsp;</td></tr>"
                             BodyString &= "<tr><td colspan=2>&nbsp;</td></tr>"
@@ -643,7 +640,7 @@ SkipNormal:
                                     BodyString &= "<table ><tr><td>Attachment: <a target='_top' href='evvalin:open?documentid=" & dr("TicketDataID").ToString & "'>" & HtmlText(AttachName) & "</a></td><tr>"
                                 End Try
 SkipNormal2:
-                                QuotedMessage = True
+                                inAttachmentTable = True
                             End If
                         End If
                     Else
@@ -656,7 +653,7 @@ SkipNormal2:
                         BodyString &= dr("ticketdataDate").ToString & vbCrLf & vbCrLf
                         Dim Body As String = dr("Data").ToString.Trim
 
-                        Dim qm1 As String = ""
+                        Dim bodyText As String = ""
                         'Here we strip all of the blank lines that follow the From: line.
                         Try
                             If Body.IndexOf("<-Message Headers->") > -1 Then
@@ -672,16 +669,16 @@ SkipNormal2:
 
                             Dim Match As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(Body, "^ *(From\:|____|\&gt\;|>|->)", System.Text.RegularExpressions.RegexOptions.Multiline)
                             If Match.Success Then
-                                qm1 &= Body.Substring(0, Match.Groups(1).Index)
-                                If qm1.EndsWith(vbCrLf) Then qm1 = qm1.Substring(0, qm1.Length - 2)
+                                bodyText &= Body.Substring(0, Match.Groups(1).Index)
+                                If bodyText.EndsWith(vbCrLf) Then bodyText = bodyText.Substring(0, bodyText.Length - 2)
                                 Exit Try
                             End If
-                            qm1 = Body
+                            bodyText = Body
                         Catch
-                            qm1 = ""
+                            bodyText = ""
                         End Try
-                        qm1 = qm1.Replace("   ", " ").Replace("  ", " ").Replace("  ", " ").Replace("<p><br></p>", "").Replace(vbCrLf & " ", vbCrLf).Replace(";" & vbCrLf, ";").Replace(">" & vbCrLf, ">").Replace(" " & vbCrLf, vbCrLf).Replace(vbCrLf & vbCrLf, vbCrLf).Replace(vbCrLf & vbCrLf, vbCrLf)
-                        BodyString &= qm1 & vbCrLf & vbCrLf
+                        bodyText = bodyText.Replace("   ", " ").Replace("  ", " ").Replace("  ", " ").Replace("<p><br></p>", "").Replace(vbCrLf & " ", vbCrLf).Replace(";" & vbCrLf, ";").Replace(">" & vbCrLf, ">").Replace(" " & vbCrLf, vbCrLf).Replace(vbCrLf & vbCrLf, vbCrLf).Replace(vbCrLf & vbCrLf, vbCrLf)
+                        BodyString &= bodyText & vbCrLf & vbCrLf
                     End If
 
                 Next

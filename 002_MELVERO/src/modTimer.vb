@@ -1,9 +1,5 @@
 Module modTimer
 
-#Region "Sreams"
-
-#End Region
-
 #Region "TimerFunctions"
     ''' <summary>
     ''' Create a timer
@@ -137,14 +133,14 @@ Module modTimer
                 Dim ticketItemType As Integer
                 'determine ticket item type
                 If FinishTicket Then
-                    ticketItemType = 6
+                    ticketItemType = clsTicket.TicketType.Ticket_Finish
                 Else
                     If SendResponse Then
-                        'Close Ticket
-                        ticketItemType = 2
+                        'Send a response
+                        ticketItemType = clsTicket.TicketType.Response
                     Else
                         'Do Nothing but Add Schedule / Notes
-                        ticketItemType = 9
+                        ticketItemType = clsTicket.TicketType.WorkItem
                     End If
                 End If
                 Return CreateTicketItem(ticket("ticketid"), ticketItemType, Notes, sig, UserID, ticket("clientid"), minutesTotal, db, signature, "", "", TimeCategory, db.TimeFormat(TimerDate), SendResponse)
