@@ -251,8 +251,8 @@ Public Class clsClient
     End Function
 
     ''' <summary>
-    ''' MobileID is ByRef. If modClient also takes it by reference, any change it makes reaches
-    ''' the caller's variable.
+    ''' MobileID is ByRef, but modClient takes it by value, so the caller's variable is never
+    ''' changed.
     ''' </summary>
     Public Function getiOSDeviceProfiles(ByRef MobileID As Integer) As DataSet
         Return modClient.getiOSDeviceProfiles(m_objDB, MobileID)

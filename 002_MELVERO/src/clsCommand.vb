@@ -15,7 +15,6 @@ Public Class clsCommand
     Function getCommandsA(Optional ByVal seperator As String = Chr(0)) As ArrayList
 
         Dim ArList As New ArrayList
-        Dim i As Integer = 0
         Dim name As String
         For Each name In [Enum].GetNames(GetType(modEnums.RemoteCommandIDs))
             ArList.Add(name + seperator)

@@ -69,11 +69,11 @@ Imports System
         Dim ret As Integer
         Try
             'before we send a remote control command, see if there is an adjacent computer at the same location that we can use for a fast path connection
-            If CmdNumber = 35 And Params = "1" Then
-                Dim tempComputerID = m_objDB.GetValue("Select ComputerID From Computers Where ComputerID <> " & ComputerID & " AND  (((Flags & 1)=0 and  TIMESTAMPDIFF(Second,Computers.LastContact,NOW())<300) or ((Flags & 1)=1 and TIMESTAMPDIFF(Second,Computers.LastContact,NOW())<15) or ((Flags & 16)=16 and TIMESTAMPDIFF(Second,Computers.LastContact,NOW())<35)) AND LocationID=(Select LocationID from Computers where ComputerID=" & ComputerID & ") ORDER BY (Flags & 1)<1,IF((Flags & 16)>0,30,300)-TIMESTAMPDIFF(Second,Computers.LastContact,NOW()) LIMIT 1", "-9999")
+            If CmdNumber = RemoteCommandIDs.FastTalk And Params = "1" Then
+                Dim adjacentComputerID = m_objDB.GetValue("Select ComputerID From Computers Where ComputerID <> " & ComputerID & " AND  (((Flags & 1)=0 and  TIMESTAMPDIFF(Second,Computers.LastContact,NOW())<300) or ((Flags & 1)=1 and TIMESTAMPDIFF(Second,Computers.LastContact,NOW())<15) or ((Flags & 16)=16 and TIMESTAMPDIFF(Second,Computers.LastContact,NOW())<35)) AND LocationID=(Select LocationID from Computers where ComputerID=" & ComputerID & ") ORDER BY (Flags & 1)<1,IF((Flags & 16)>0,30,300)-TIMESTAMPDIFF(Second,Computers.LastContact,NOW()) LIMIT 1", "-9999")
 
-                If CInt(tempComputerID) > 0 Then
-                    m_objDB.ExecuteL("Insert Into commands (ComputerID, Command, Parameters, FastTalk) values ('" & tempComputerID & "', '35', " & _
+                If CInt(adjacentComputerID) > 0 Then
+                    m_objDB.ExecuteL("Insert Into commands (ComputerID, Command, Parameters, FastTalk) values ('" & adjacentComputerID & "', '35', " & _
                     modDBHelper.CheckString(m_objDB.GetValue("Select LocalAddress From Computers Where ComputerID=" & ComputerID, "-9999"), " ") & ", '1' )")
                 End If
             End If
@@ -93,14 +93,14 @@ Imports System
 
     Public Function WakeOnLan(ByVal ComputerID As Integer) As String
         Try
-            Dim tempString = m_objDB.GetValue("Select NIC from computers where computerid = " & ComputerID, "-9999")
-            If Not tempString = "-9999" And Not tempString = "" Then
-                Dim tempNIC As String() = tempString.Split(":"c)
-                If tempNIC.Length >= 4 Then
-                    Dim macOut As String = Trim(tempNIC(3))
-                    Dim tempMAC As String() = macOut.Split("-"c)
-                    If tempMAC.Length = 6 Then
-                        sendCommand(ComputerID, 64, macOut.Replace("-", ":"))
+            Dim nic = m_objDB.GetValue("Select NIC from computers where computerid = " & ComputerID, "-9999")
+            If Not nic = "-9999" And Not nic = "" Then
+                Dim nicFields As String() = nic.Split(":"c)
+                If nicFields.Length >= 4 Then
+                    Dim macOut As String = Trim(nicFields(3))
+                    Dim macParts As String() = macOut.Split("-"c)
+                    If macParts.Length = 6 Then
+                        sendCommand(ComputerID, RemoteCommandIDs.WakeOnLan, macOut.Replace("-", ":"))
                         Return "WakeOnLan Packet Sent to : " & macOut
                     Else
                         Return "Error: MAC Address Not Valid : " & macOut
@@ -119,8 +119,7 @@ Imports System
 
     Public Function checkCommandStatus(ByVal cmdID As Integer, ByVal Seperator As String) As String
         Dim safeSeperator As String = Replace(Replace(Seperator, "\", "\\"), "'", "''")
-        Dim returnVal = m_objDB.GetValue("Select CONVERT(CONCAT(`status`, '" & safeSeperator & "', `output`) using UTF8) from commands where cmdid = " & cmdID, "-9999")
-        Return returnVal
+        Return m_objDB.GetValue("Select CONVERT(CONCAT(`status`, '" & safeSeperator & "', `output`) using UTF8) from commands where cmdid = " & cmdID, "-9999")
     End Function
 
     Public Function isInFastTalk(ByVal ComputerID As Integer) As Boolean

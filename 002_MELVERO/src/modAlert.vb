@@ -31,20 +31,20 @@ Module modAlert
     End Function
     Private Function getAlertsDS(ByVal db As clsDB, ByVal af As AlertFilterType, ByVal id As Integer, Optional ByVal count As Integer = 0, Optional ByVal start As Integer = 0) As DataSet
         Dim sql As String
-        Dim tmp As String = ""
+        Dim whereClause As String = ""
         Select Case af
             Case AlertFilterType.All
             Case AlertFilterType.Client
-                tmp = " where ClientID = "
+                whereClause = " where ClientID = "
             Case AlertFilterType.Computer
-                tmp = " where ComputeriD = "
+                whereClause = " where ComputeriD = "
             Case AlertFilterType.Location
-                tmp = " where LocationID = "
+                whereClause = " where LocationID = "
         End Select
         If id > 0 Then
-            tmp &= CheckString(CStr(id), " ")
+            whereClause &= CheckString(CStr(id), " ")
         End If
-        sql = "select * from alerts " & tmp
+        sql = "select * from alerts " & whereClause
         sql &= " order by AlertDate desc"
         sql &= db.Limit(count, start)
         Return db.ExecuteDataTable(sql)

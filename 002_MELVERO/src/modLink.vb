@@ -58,8 +58,7 @@ Module modLink
     End Function
 
     Friend Function getCategoriesA(ByVal db As clsDB) As ArrayList
-        Dim sql As String = ""
-        sql = "select distinct `Category` from links"
+        Dim sql As String = "select distinct `Category` from links"
         Return db.GetValues(sql)
     End Function
 

@@ -98,16 +98,16 @@ Module modLocation
 	End Function
 	Friend Function getContactID(ByVal LocationID As Integer, ByVal db As clsDB) As Integer
 		Dim SQLText As String = "select `ContactID` from locations where `LocationID`=" & LocationID
-		Return CType(db.GetValue(SqlText, "-9999"), Integer)
+		Return CType(db.GetValue(SQLText, "-9999"), Integer)
 	End Function
 	Friend Function getComputersA(ByVal LocationID As Integer, ByVal db As clsDB, Optional ByVal Seperator As String = "CHAR(0)") As System.Collections.ArrayList
 		Dim SQLText As String = "select convert(CONCAT(`Name`," & Seperator & ",`ComputerID`) using latin1) from computers where `LocationID`=" & LocationID & " order by `Name`"
-		Return db.GetValues(SqlText)
+		Return db.GetValues(SQLText)
 	End Function
 	Friend Function getComputersDS(ByVal LocationID As Integer, ByVal db As clsDB, Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As System.Data.DataSet
 		Dim SQLText As String = "select * from computers where `LocationID` = " & LocationID
-		SqlText &= db.Limit(Count, Start)
-		Return db.ExecuteDataTable(SqlText)
+		SQLText &= db.Limit(Count, Start)
+		Return db.ExecuteDataTable(SQLText)
 	End Function
 	Friend Function getName(ByVal LocationID As Integer, ByVal db As clsDB) As String
 		Return modAPI.getLocationValue(db, "Name", LocationID)

@@ -48,8 +48,8 @@ Module modProject
 			SQLText &= "`DateDue`=" & db.TimeFormat(.DueDate) & ","
 			SQLText &= "`Last_Date`=" & db.TimeFormat(.Last_Date) & ","
 			SQLText &= "`Last_User`=" & modDBHelper.CheckString(.Last_User, " ")
-			SqlText &= "where `ProjectID` = " & .ProjectID
-            Save = db.Execute(SqlText)
+			SQLText &= "where `ProjectID` = " & .ProjectID
+            Save = db.Execute(SQLText)
 		End With
 	End Function
 	Friend Function getProjectsA(ByVal db As clsDB, Optional ByVal Seperator As String = "CHAR(0)") As System.Collections.ArrayList
@@ -58,15 +58,15 @@ Module modProject
 	End Function
 	Friend Function getProjectDR(ByVal ProjectID As Integer, ByVal db As clsDB) As System.Data.DataRow
 		Dim SQLText As String = "select * from projects where `ProjectID` = " & ProjectID
-		Return db.ExecuteDataRow(SqlText)
+		Return db.ExecuteDataRow(SQLText)
 	End Function
 	Friend Function getClientID(ByVal ProjectID As Integer, ByVal db As clsDB) As Integer
 		Dim SQLText As String = "select `ClientID` from projects where `ProjectID` = " & ProjectID
-		Return CType(db.GetValue(SqlText, "-9999"), Integer)
+		Return CType(db.GetValue(SQLText, "-9999"), Integer)
 	End Function
 	Friend Function getTicketID(ByVal ProjectID As Integer, ByVal db As clsDB) As Integer
 		Dim SQLText As String = "select `TicketID` from projects where `ProjectID` = " & ProjectID
-		Return CType(db.GetValue(SqlText, "-9999"), Integer)
+		Return CType(db.GetValue(SQLText, "-9999"), Integer)
 	End Function
 	Friend Function getLeader(ByVal ProjectID As Integer, ByVal db As clsDB) As Integer
 		Dim SqlText As String = "select `Leader` from projects where `ProjectID` = " & ProjectID
@@ -78,7 +78,7 @@ Module modProject
 	End Function
 	Friend Function getTicketsA(ByVal ProjectID As Integer, ByVal db As clsDB, Optional ByVal Seperator As String = "CHAR(0)") As System.Collections.ArrayList
 		Dim SqlText As String = "select convert(CONCAT(`Subject`," & Seperator & ",`TicketID`) using latin1) from tickets where `ProjectID` = " & ProjectID & " order by `Subject`"
-		Return db.GetValues(SQLText)
+		Return db.GetValues(SqlText)
 	End Function
 	Friend Function getTicketsDS(ByVal ProjectID As Integer, ByVal db As clsDB, Optional ByVal Count As Integer = 0, Optional ByVal Start As Integer = 0) As System.Data.DataSet
 		Dim SqlText As String = "select * from tickets where `ProjectID` = " & ProjectID

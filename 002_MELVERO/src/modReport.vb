@@ -12,9 +12,9 @@ Module modReport
 		If SearchName <> "" Then
 			SQLText &= "where name like '%" & MySqlHelper.EscapeString(SearchName) & "%' "
 		End If
-		SqlText &= " order by Name "
-		SqlText &= db.Limit(Count, Start)
-		Return db.GetValues(SqlText)
+		SQLText &= " order by Name "
+		SQLText &= db.Limit(Count, Start)
+		Return db.GetValues(SQLText)
 	End Function
 	''' <summary>
 	''' Sends a report to an email address via the quick script
@@ -39,9 +39,9 @@ Module modReport
 
 				packScript.ModifyScriptGuid(ScriptGUID)
 				Dim SQLText As String = packScript.BuildLtScriptsInsertStatement
-				Dim x As Integer
-				x = db.ExecuteL(SQLText)
-				If x < 1 Then
+				Dim newScriptID As Integer
+				newScriptID = db.ExecuteL(SQLText)
+				If newScriptID < 1 Then
 					Return False
 				End If
 				ScriptID = db.GetValue("Select scriptid from lt_scripts where ScriptName = 'Run Report From Phone'", "-9999")

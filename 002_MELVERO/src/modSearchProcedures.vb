@@ -8,54 +8,54 @@ Imports MySql.Data
 Module modSearchProcedures
 
 	Friend Function ClientSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
-		Dim S As String
+		Dim sql As String
 		' The search text sits inside single quotes, so it is escaped first; an unescaped quote
 		' would end the literal early. A null search is sent as an empty string. Page and PageSize
 		' are integers and go in unquoted.
-		S = "call sp_ClientSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
-		Return db.ExecuteDataTable(S)
+		sql = "call sp_ClientSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(sql)
 	End Function
 
 	Friend Function ComputerSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
-		Dim S As String
-		S = "call sp_ComputerSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
-		Return db.ExecuteDataTable(S)
+		Dim sql As String
+		sql = "call sp_ComputerSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(sql)
 	End Function
 
 	Friend Function ContactSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
-		Dim S As String
-		S = "call sp_ContactSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
-		Return db.ExecuteDataTable(S)
+		Dim sql As String
+		sql = "call sp_ContactSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(sql)
 	End Function
 
 	Friend Function LocationSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
-		Dim S As String
-		S = "call sp_LocationSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
-		Return db.ExecuteDataTable(S)
+		Dim sql As String
+		sql = "call sp_LocationSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(sql)
 	End Function
 
 	Friend Function NetworkDeviceSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
-		Dim S As String
-		S = "call sp_NetworkDeviceSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
-		Return db.ExecuteDataTable(S)
+		Dim sql As String
+		sql = "call sp_NetworkDeviceSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(sql)
 	End Function
 
 	Friend Function PasswordSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
-		Dim S As String
-		S = "call sp_PasswordSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
-		Return db.ExecuteDataTable(S)
+		Dim sql As String
+		sql = "call sp_PasswordSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(sql)
 	End Function
 
 	Friend Function ProductkeySimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
-		Dim S As String
-		S = "call sp_ProductkeySimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
-		Return db.ExecuteDataTable(S)
+		Dim sql As String
+		sql = "call sp_ProductkeySimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(sql)
 	End Function
 
 	Friend Function TicketSimpleSearch(ByVal Search As String, ByVal db As clsDB, ByVal Page As Integer, ByVal PageSize As Integer) As DataSet
-		Dim S As String
-		S = "call sp_TicketSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
-		Return db.ExecuteDataTable(S)
+		Dim sql As String
+		sql = "call sp_TicketSimpleSearch('" & MySqlHelper.EscapeString(If(Search, "")) & "'," & Page & "," & PageSize & "," & G_Perm.UserID & ")"
+		Return db.ExecuteDataTable(sql)
 	End Function
 
 End Module
